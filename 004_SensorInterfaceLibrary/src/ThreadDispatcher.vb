@@ -1,0 +1,311 @@
+Imports System.Threading
+Imports System.Reflection
+Imports ComLibrary.CommonInterface
+''' <summary>
+''' Dispatches commands provided by his implementation and 
+''' ensures thread safety
+''' </summary>
+Public Class ThreadDispatcher
+    ''' <summary>
+    ''' This first worker thread is never started. LookforWork creates a new Thread for each job
+    ''' because a Thread object cannot be restarted, and until then Busy reports False.
+    ''' </summary>
+    Dim _WorkerThread As New Thread(AddressOf DoWork),
+    _SearcherThread As New Thread(AddressOf LookforWork),
+    _PollingThread As New Thread(AddressOf PollSensor)
+    ''' <summary>
+    ''' Enqueue and Dequeue run under SyncLock Me, while Count is read without the lock.
+    ''' </summary>
+    Dim _JobQueue As New Queue(Of TaskAttributes)
+    Dim _CurrentJob As TaskAttributes
+    Dim _oSensorType As Type
+    Dim _oSensorObject As Object
+    Public WithEvents _SensorInterface As SensorWorker
+
+    ''' <summary>
+    ''' Determines whether the dispatcher has to loop 
+    ''' </summary>
+    Dim _RunningStatus As Boolean
+    Dim TheBridge As ComLibrary.CommonInterface
+    Event TaskCompleted(ByVal sender As Object, ByVal e As TaskCompleteEventArgs)
+    Event TaskUpdate(ByVal sender As Object, ByVal e As TaskProgressUpdateEventArgs)
+    Event TaskFailure(ByVal sender As Object, ByVal e As TaskErrorEventArgs)
+
+
+    ''' <summary>
+    ''' Defines the supported sensor types
+    ''' </summary> 
+    Public Enum SensorType
+        ''' <summary>
+        ''' Hex and decimal are mixed: K22OC &amp;H2C is case 44 below, and K33ICBV2 &amp;H6E is
+        ''' case 110.
+        ''' </summary>
+        K22OC = &H2C
+        K22PWM = 41
+        K22LO = 54
+        K22OTH = 105
+        K30 = &H24
+        K33ICB = &H50
+        K33BLG = 81
+        K33ELG = 85
+        eSense = &H4F
+        K33ELGNEW = 93
+        K33BLGNEW = 106
+        eSenseOld = 98
+        K30V2 = 102
+        K33ICBV2 = &H6E
+        K30FS = 127
+    End Enum
+    Public MeterID As SensorType
+    Dim _Serial As Integer
+    Dim _I2CAddress As Byte
+    Dim _MeterID As Integer
+    ''' <summary>
+    ''' Returns the number of jobs in the que.
+    ''' </summary>
+    ''' <value>Number of Jobs</value>
+    ''' <returns>Number of Jobs</returns>
+    ReadOnly Property JobCount() As Integer
+        Get
+            Return _JobQueue.Count
+        End Get
+    End Property
+    ''' <summary>
+    '''  Determines whether the thread is active
+    ''' </summary>
+    ''' <returns>Returns TRUE if thread is active</returns>
+    ReadOnly Property Busy() As Boolean
+        Get
+            Return _WorkerThread.IsAlive
+        End Get
+    End Property
+
+
+    ''' <summary>
+    ''' Identification runs on its own thread so a silent sensor can be abandoned. The full 5 s wait
+    ''' is always spent, and if identification is still running it is aborted and the constructor
+    ''' throws.
+    ''' </summary>
+    Public Sub New(ByRef Bridge As ComLibrary.CommonInterface)
+
+        _RunningStatus = True
+        TheBridge = Bridge
+        Dim IdentifySensorThread As New Thread(AddressOf IdentifySensor)
+        IdentifySensorThread.Start()
+        Thread.Sleep(5000)
+        If IdentifySensorThread.IsAlive = True Then
+            IdentifySensorThread.Abort()
+            Throw New Exception("Sensor Failed to Initalize. Please ensure connection.")
+        End If
+        ' The ID must be one of the listed cases, otherwise _SensorInterface and _oSensorType
+        ' remain Nothing.
+        MeterID = _MeterID
+        Select Case _MeterID
+            Case 54
+                _SensorInterface = New IK22(TheBridge)
+                _oSensorType = GetType(IK22)
+            Case 44
+                _SensorInterface = New IK22(TheBridge)
+                _oSensorType = GetType(IK22)
+            Case 41
+                _SensorInterface = New IK22PWM(TheBridge)
+                _oSensorType = GetType(IK22PWM)
+            Case 105
+                _SensorInterface = New IK22PWM(TheBridge)
+                _oSensorType = GetType(IK22PWM)
+            Case &H24
+                _SensorInterface = New IK30(TheBridge)
+                _oSensorType = GetType(IK30)
+            Case 127
+                _SensorInterface = New IK30(TheBridge)
+                _oSensorType = GetType(IK30)
+            Case 102
+                _SensorInterface = New IK30(TheBridge)
+                _oSensorType = GetType(IK30)
+            Case 81
+                _SensorInterface = New IK33(TheBridge)
+                _oSensorType = GetType(IK33)
+            Case 85
+                _SensorInterface = New IK33(TheBridge)
+                _oSensorType = GetType(IK33)
+            Case 93
+                _SensorInterface = New IK33(TheBridge)
+                _oSensorType = GetType(IK33)
+            Case 106
+                _SensorInterface = New IK33(TheBridge)
+                _oSensorType = GetType(IK33)
+            Case &H50
+                _SensorInterface = New IK33ICB(TheBridge)
+                _oSensorType = GetType(IK33ICB)
+            Case &H4F
+                _SensorInterface = New IeSense(TheBridge)
+                _oSensorType = GetType(IeSense)
+            Case 98
+                _SensorInterface = New IeSense(TheBridge)
+                _oSensorType = GetType(IeSense)
+            Case 110
+                _SensorInterface = New IK33ICB(TheBridge)
+                _oSensorType = GetType(IK33ICB)
+        End Select
+
+    End Sub
+    Private Sub IdentifySensor()
+        Dim InfoPacket As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Do Until InfoPacket.Code = ComLibrary.Response.ECode.Success
+            InfoPacket = TheBridge.GetData(32, 1, 0)
+        Loop
+        ' Bytes 8-11 form a big-endian serial, so {0, 1, 0, 2} gives 65538.
+        _Serial = InfoPacket.Bytes(8) * 256 ^ 3 + InfoPacket.Bytes(9) * 256 ^ 2 + InfoPacket.Bytes(10) * 256 + InfoPacket.Bytes(11)
+        _I2CAddress = InfoPacket.Bytes(0)
+        ' Bytes 12-14 form a big-endian meter ID, so {0, 0, &H50} gives 80, K33ICB.
+        _MeterID = InfoPacket.Bytes(12) * 256 ^ 2 + InfoPacket.Bytes(13) * 256 + InfoPacket.Bytes(14)
+    End Sub
+    ''' <summary>
+    ''' Adds a job to the JobQueue
+    ''' </summary>
+    ''' <param name="Job">Task to be added. Make sure the task name and value are correct. Valid tasks can be found in the sensor classes library.</param>
+    Public Sub AddJob(ByRef Job As TaskAttributes)
+        ' Takes the same lock LookforWork uses to dequeue.
+        SyncLock Me
+            _JobQueue.Enqueue(Job)
+        End SyncLock
+    End Sub
+    ''' <summary>
+    ''' Starts the thread dispatcher which will try to gain control over the port and pass commands to the thread
+    ''' </summary>
+    Public Sub Start()
+        ' The threads are created with the instance, so a second call to Start throws
+        ' ThreadStateException.
+        _RunningStatus = True
+        _SearcherThread.Start()
+        _PollingThread.Start()
+    End Sub
+    ''' <summary>
+    ''' Stops the thread and waits for the current task to finish
+    ''' </summary>
+    Public Sub StopTasks(ByVal GracefulStop As Boolean)
+        ' Only the flag is set. Both loops see it on their next pass, so each Join can wait for a
+        ' full poll plus its sleep. The worker thread is not joined.
+        SyncLock Me
+            _RunningStatus = False
+        End SyncLock
+        _SearcherThread.Join()
+        _PollingThread.Join()
+    End Sub
+    ''' <summary>
+    ''' Kills the thread and clears the Job Que. Use if the UI needs to terminate
+    ''' </summary>
+    Public Sub ForceStop()
+        ' Abort can stop a job between two SendData calls, leaving a setting partly written on the
+        ' sensor.
+        If _WorkerThread.IsAlive Then _WorkerThread.Abort()
+        If _SearcherThread.IsAlive Then _SearcherThread.Abort()
+        If _PollingThread.IsAlive Then _PollingThread.Abort()
+        SyncLock Me
+            _JobQueue.Clear()
+            _CurrentJob = Nothing
+        End SyncLock
+    End Sub
+    ''' <summary>
+    ''' A method that continuously Polls the sensor
+    ''' </summary>
+    Private Sub PollSensor()
+        ' Poll runs before the flag check, so one more poll happens after StopTasks.
+        While True
+            _SensorInterface.Poll()
+            If _RunningStatus = False Then Exit Sub
+            Thread.Sleep(1000)
+        End While
+    End Sub
+    ''' <summary>
+    ''' A method that looks for the next task
+    ''' </summary>
+    Private Sub LookforWork()
+        While True
+            ' A job ends only when its sensor method raises TaskCompleted or TaskFailure, or when
+            ' DoWork rejects it. Until then no further job starts.
+            If _CurrentJob Is Nothing And _JobQueue.Count > 0 And _WorkerThread.IsAlive = False Then
+                SyncLock Me
+                    ' This is the only place that dequeues, so the unlocked Count check above
+                    ' still holds here.
+                    _CurrentJob = _JobQueue.Dequeue
+                End SyncLock
+                _WorkerThread = New Thread(AddressOf DoWork)
+                _WorkerThread.Start()
+            End If
+            If _RunningStatus = False Then Exit Sub
+            Thread.Sleep(50)
+        End While
+
+    End Sub
+    ''' <summary>
+    ''' A method that performs the work passed to it by LookForWork. No need to call this method.
+    ''' </summary>
+    Private Sub DoWork()
+        ' GetMethod matches a public method by exact, case-sensitive name, and an overloaded name
+        ' throws AmbiguousMatchException.
+        Dim Task As MethodInfo = _oSensorType.GetMethod(_CurrentJob.TaskToComplete)
+        If Task IsNot Nothing And _CurrentJob IsNot Nothing Then
+            ' The casts keep the same object, and Invoke dispatches on its runtime type.
+            Select Case MeterID
+                Case 54
+                    Task.Invoke(CType(_SensorInterface, IK22), _CurrentJob.Value)
+                Case 44
+                    Task.Invoke(CType(_SensorInterface, IK22), _CurrentJob.Value)
+                Case 105
+                    Task.Invoke(CType(_SensorInterface, IK22PWM), _CurrentJob.Value)
+                Case 41
+                    Task.Invoke(CType(_SensorInterface, IK22PWM), _CurrentJob.Value)
+                Case &H24
+                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                Case 127
+                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                Case 102
+                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                Case 81
+                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                Case 85
+                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                Case &H50
+                    Task.Invoke(CType(_SensorInterface, IK33ICB), _CurrentJob.Value)
+                Case 110
+                    Task.Invoke(CType(_SensorInterface, IK33ICB), _CurrentJob.Value)
+                Case &H4F
+                    Task.Invoke(CType(_SensorInterface, IeSense), _CurrentJob.Value)
+                Case 98
+                    Task.Invoke(CType(_SensorInterface, IeSense), _CurrentJob.Value)
+                Case 106
+                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                Case 93
+                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+            End Select
+        Else
+            ' Unknown task names are reported as TaskNotValid and the slot is cleared so the next
+            ' job can start.
+            Dim eventargs As New TaskErrorEventArgs(_CurrentJob.TaskToComplete, TaskErrorEventArgs.TaskErrorEnum.TaskNotValid)
+            RaiseEvent TaskFailure(Me, eventargs)
+            _CurrentJob = Nothing
+        End If
+    End Sub
+    ''' <summary>
+    ''' Runs on the thread that raised the sensor event, usually the worker or polling thread, so UI
+    ''' subscribers must marshal calls. Every completion, including each "Poll", clears the current
+    ''' job.
+    ''' </summary>
+    Private Sub TaskCompletedEventHdlr(ByVal sender As Object, ByVal e As TaskCompleteEventArgs) Handles _SensorInterface.TaskCompleted
+        RaiseEvent TaskCompleted(Me, e)
+        SyncLock Me
+            _CurrentJob = Nothing
+        End SyncLock
+    End Sub
+    Private Sub TaskUpdateEventHdlr(ByVal sender As Object, ByVal e As TaskProgressUpdateEventArgs) Handles _SensorInterface.TaskUpdate
+        RaiseEvent TaskUpdate(Me, e)
+    End Sub
+    Private Sub TaskErrorEventHdlr(ByVal sender As Object, ByVal e As TaskErrorEventArgs) Handles _SensorInterface.TaskFailure
+        ' A failure also clears the current job, so the next queued job can start.
+        RaiseEvent TaskFailure(Me, e)
+        SyncLock Me
+            _CurrentJob = Nothing
+        End SyncLock
+    End Sub
+End Class
