@@ -6,7 +6,7 @@ Public Class Response
     Public Code As ECode
     Public Bytes() As Byte
 
-    Public Sub New(ByVal ErrorCode As ECode, _
+    Public Sub New(Optional ByVal ErrorCode As ECode = ECode.NoResponse, _
         Optional ByVal ReponseBytes() As Byte = Nothing)
 
         Code = ErrorCode
@@ -21,6 +21,12 @@ Public Class Response
         SensorBusy
         Success
         BadChecksum
+        ' Start values that callers give a Response before their read's retry loop.
+        Null
+        OK
+        Error_
+        ' Another name for Success: a read that returned its data.
+        Data = Success
     End Enum
 
 End Class

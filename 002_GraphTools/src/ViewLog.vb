@@ -192,6 +192,27 @@ Public Class ViewLog
         RaiseEvent ShowCustomizeDialog(sender, e)
     End Sub
 
+    ''' <summary>
+    ''' Shows the time and the CO2 value under the mouse in the status bar and, while Show Line is
+    ''' checked, moves the cursor line to the mouse. Returns False so that ZedGraph goes on with its
+    ''' own handling.
+    ''' </summary>
+    Private Function Graph_MouseMoveEvent(ByVal sender As ZedGraph.ZedGraphControl, ByVal e As MouseEventArgs) As Boolean
+        Dim mypane As ZedGraph.GraphPane = Graph.GraphPane
+        Dim x, y As Double
+        mypane.ReverseTransform(New PointF(e.X, e.Y), x, y)
+        ToolStripStatusLabel1.Text = Date.FromOADate(x).ToString("MMM-dd HH:mm:ss") & "  CO2: " & Math.Round(y) & " ppm"
+
+        If chk_show_line.Checked Then
+            Dim cursorLine As ZedGraph.LineObj = mypane.GraphObjList("cursorLine")
+            ' The line's X is a fraction of the chart's width.
+            cursorLine.Location.X = (e.X - mypane.Chart.Rect.Left) / mypane.Chart.Rect.Width
+            cursorLine.IsVisible = True
+            Graph.Refresh()
+        End If
+        Return False
+    End Function
+
     Private Sub chk_show_line_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_show_line.CheckedChanged
         Select Case chk_show_line.Checked
             Case False

@@ -190,5 +190,13 @@ namespace USB2IIC
         [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [global::System.Runtime.InteropServices.DispIdAttribute(228)]
         public virtual extern int InitUSB2IIC_Ex([global::System.Runtime.InteropServices.InAttribute()] int ProcessID);
+
+        public virtual extern event IUSB2IICcomEvents_BridgeConnectedEventHandler BridgeConnected;
+
+        public virtual extern event IUSB2IICcomEvents_BridgeDisconnectedEventHandler BridgeDisconnected;
+
+        public virtual extern event IUSB2IICcomEvents_TransferFinishedEventHandler TransferFinished;
+
+        public virtual extern event IUSB2IICcomEvents_TransferErrorEventHandler TransferError;
     }
 }

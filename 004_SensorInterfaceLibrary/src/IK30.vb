@@ -187,7 +187,7 @@ Public Class IK30
                 TheBridge.SendData(102, CommonInterface.Location.ENTIRE, LVV)
                 TheBridge.SendData(100, CommonInterface.Location.ENTIRE, HVV)
 
-                If oOutputConfig.b = OutputConfig.OutputType.Digital Then
+                If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then
                     SetBit(7, 1, False)
 
                 Else
@@ -204,7 +204,7 @@ Public Class IK30
                 TheBridge.SendData(90, CommonInterface.Location.ENTIRE, LVV)
                 TheBridge.SendData(88, CommonInterface.Location.ENTIRE, HVV)
 
-                If oOutputConfig.b = OutputConfig.OutputType.Digital Then
+                If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then
                     SetBit(7, 0, False)
                 Else
                     SetBit(7, 0, True)
@@ -251,10 +251,10 @@ Public Class IK30
             bins = TheBridge.GetData(7, CommonInterface.Location.ENTIRE, 1)
         End While
 
-        If Not GetBit(bins.Bytes, 0, 0) Then Output1.b = OutputConfig.OutputType.Digital Else Output1.b = OutputConfig.OutputType.Analog
+        If Not GetBit(bins.Bytes, 0, 0) Then Output1.Kind = OutputConfig.OutputType.Digital Else Output1.Kind = OutputConfig.OutputType.Analog
 
 
-        If GetBit(bins.Bytes, 0, 1) Then Output2.b = OutputConfig.OutputType.Analog Else Output2.b = OutputConfig.OutputType.Digital
+        If GetBit(bins.Bytes, 0, 1) Then Me.Output2.Kind = OutputConfig.OutputType.Analog Else Me.Output2.Kind = OutputConfig.OutputType.Digital
 
         Output1.LowCO2 = GetInteger(alloutput.Bytes, 2)
         Output1.HighCO2 = GetInteger(alloutput.Bytes, 4) + Output1.LowCO2
@@ -262,10 +262,10 @@ Public Class IK30
         ' and as 2.5 V for output 2.
         Output1.LowVoltage = GetInteger(alloutput.Bytes, 10) / 1024 * 10
         Output1.HighVoltage = GetInteger(alloutput.Bytes, 8) / 1024 * 10
-        Output2.LowCO2 = GetInteger(alloutput.Bytes, 14)
-        Output2.HighCO2 = GetInteger(output2.Bytes, 0) + Output2.LowCO2
-        Output2.HighVoltage = GetInteger(output2.Bytes, 4) / 1024 * 5
-        Output2.LowVoltage = GetInteger(output2.Bytes, 6) / 1024 * 5
+        Me.Output2.LowCO2 = GetInteger(alloutput.Bytes, 14)
+        Me.Output2.HighCO2 = GetInteger(output2.Bytes, 0) + Me.Output2.LowCO2
+        Me.Output2.HighVoltage = GetInteger(output2.Bytes, 4) / 1024 * 5
+        Me.Output2.LowVoltage = GetInteger(output2.Bytes, 6) / 1024 * 5
 
         Output3.LowCO2 = GetInteger(output2.Bytes, 10)
         Output3.HighCO2 = GetInteger(output2.Bytes, 12) + Output3.LowCO2

@@ -80,8 +80,8 @@ Public Class IK33
                     TheBridge.SendData(185, ComLibrary.CommonInterface.Location.None, outarr)
                 Case 3
                     ' LED 3 is split across two writes, at 190 and 192.
-                    TheBridge.SendData(190, ComLibrary.CommonInterface.Location.None, outarr.GetRange(0, 2))
-                    TheBridge.SendData(192, ComLibrary.CommonInterface.Location.None, outarr.GetRange(2, outarr.Length - 2))
+                    TheBridge.SendData(190, ComLibrary.CommonInterface.Location.None, outarr.Take(2).ToArray())
+                    TheBridge.SendData(192, ComLibrary.CommonInterface.Location.None, outarr.Skip(2).ToArray())
                 Case 4
                     TheBridge.SendData(195, ComLibrary.CommonInterface.Location.None, outarr)
             End Select

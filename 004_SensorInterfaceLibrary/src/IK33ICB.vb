@@ -1,4 +1,3 @@
-Imports ComLibrary.CommonInterface
 ''' <summary>
 ''' Provides connectivity to a single K33 ICB sensor.
 ''' </summary>
@@ -173,11 +172,11 @@ Public Class IK33ICB : Inherits SensorWorker
         Loop
 
         'Read Output 1
-        If GetBit(resp4.Bytes, 0, 0) = False Then Output1.b = OutputConfig.OutputType.Digital Else Output1.b = OutputConfig.OutputType.PWM
+        If GetBit(resp4.Bytes, 0, 0) = False Then Output1.Kind = OutputConfig.OutputType.Digital Else Output1.Kind = OutputConfig.OutputType.PWM
 
         ' Register 7 holds output logic. Bit 0 set means Output1 is PWM, clear means digital. Bit
         ' 1 set means Output2 is analog, clear means digital. Save_Output writes the same bits.
-        If GetBit(resp4.Bytes, 0, 1) = True Then Output2.b = OutputConfig.OutputType.Analog Else Output2.b = OutputConfig.OutputType.Digital
+        If GetBit(resp4.Bytes, 0, 1) = True Then Output2.Kind = OutputConfig.OutputType.Analog Else Output2.Kind = OutputConfig.OutputType.Digital
 
         ' CO2 limits are stored in 10 ppm units, with the high limit as a span above the low. Raw
         ' 40 and 160 give LowCO2 400 and HighCO2 2000.
@@ -186,7 +185,7 @@ Public Class IK33ICB : Inherits SensorWorker
         ' Pulse times are stored in half units, so they are halved here and doubled again by
         ' Save_Output.
         Output1.PulsePeriod = GetInteger(resp1.Bytes, 12) / 2
-        If Output1.b = OutputConfig.OutputType.PWM Then 'read pwm parameters
+        If Output1.Kind = OutputConfig.OutputType.PWM Then 'read pwm parameters
             Output1.LongPulse = GetInteger(resp1.Bytes, 8) / 2
             Output1.ShortPulse = GetInteger(resp1.Bytes, 10) / 2
         Else
@@ -228,8 +227,8 @@ Public Class IK33ICB : Inherits SensorWorker
             Dim pulseperiod(), LowCO2(), HighCO2(), longP(), shortP() As Byte
             ' Digital outputs and zero voltages get fixed values: 0 for low and full scale 16383
             ' for high. For example, 2.5 V gives 8191.5, which CType rounds to even, giving 8192.
-            If oOutputConfig.LowVoltage = 0 Or oOutputConfig.b = OutputConfig.OutputType.Digital Then SamplePoint = 0 Else SamplePoint = CType(oOutputConfig.LowVoltage / 5 * 16383, UInt16)
-            If oOutputConfig.HighVoltage = 0 Or oOutputConfig.b = OutputConfig.OutputType.Digital Then HighV = 1 * 16383 Else HighV = CType(oOutputConfig.HighVoltage / 5 * 16383, UInt16)
+            If oOutputConfig.LowVoltage = 0 Or oOutputConfig.Kind = OutputConfig.OutputType.Digital Then SamplePoint = 0 Else SamplePoint = CType(oOutputConfig.LowVoltage / 5 * 16383, UInt16)
+            If oOutputConfig.HighVoltage = 0 Or oOutputConfig.Kind = OutputConfig.OutputType.Digital Then HighV = 1 * 16383 Else HighV = CType(oOutputConfig.HighVoltage / 5 * 16383, UInt16)
             ' A PulsePeriod of 10 is sent as 20 = {&H00, &H14}, high byte first.
             tempdata = BitConverter.GetBytes(CType(oOutputConfig.PulsePeriod * 2, UInt16))
             pulseperiod = {tempdata(1), tempdata(0)}
@@ -241,7 +240,7 @@ Public Class IK33ICB : Inherits SensorWorker
             HighCO2 = {tempdata(1), tempdata(0)}
             ' For PWM, the same two 16-bit slots carry the short and long pulse lengths instead of
             ' the voltages computed above.
-            If oOutputConfig.b = OutputConfig.OutputType.PWM Then 'PWM
+            If oOutputConfig.Kind = OutputConfig.OutputType.PWM Then 'PWM
                 SamplePoint = CType(oOutputConfig.ShortPulse * 2, UInt16)
                 HighV = CType(oOutputConfig.LongPulse * 2, UInt16)
             End If
@@ -257,13 +256,13 @@ Public Class IK33ICB : Inherits SensorWorker
                     ' CO2, 4 span, 8 long/high, 10 short/low, 12 pulse period.
                     TheBridge.SendData(&H52, 0, LowCO2)
                     TheBridge.SendData(&H54, 0, HighCO2)
-                    If oOutputConfig.b = OutputConfig.OutputType.Digital Then SetBit(7, 0, False) Else SetBit(7, 0, True)
+                    If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then SetBit(7, 0, False) Else SetBit(7, 0, True)
                     TheBridge.SendData(&H5A, 0, shortP)
                     TheBridge.SendData(&H58, 0, longP)
                     TheBridge.SendData(&H5C, 0, pulseperiod)
                 ' Output 2 has no pulse period register.
                 Case 2
-                    If oOutputConfig.b = OutputConfig.OutputType.Digital Then SetBit(7, 1, False) Else SetBit(7, 1, True)
+                    If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then SetBit(7, 1, False) Else SetBit(7, 1, True)
                     TheBridge.SendData(&H60, 0, LowCO2)
                     TheBridge.SendData(&H62, 0, HighCO2)
                     TheBridge.SendData(&H68, 0, shortP)

@@ -160,7 +160,7 @@ Public Class IeSense
 
         TempCOAmp = New Byte(1) {}
         ' For analog, the span stays as two zero bytes. Output 1 replaces it with HighCO2 below.
-        If oOutputConfig.Output = OutputConfig.OutputType.Analog Then
+        If oOutputConfig.Kind = OutputConfig.OutputType.Analog Then
         Else
             ' Span = (High - Low) * 16383 / Volt10. For example, with Low 400, High 2000 and full
             ' scale, the span is 1600. CUShort throws if the result is above 65535.
@@ -184,13 +184,13 @@ Public Class IeSense
                 TheBridge.SendData(96, ComLibrary.CommonInterface.Location.RAM, TempCOAmp)
                 TheBridge.SendData(140, ComLibrary.CommonInterface.Location.RAM, CMute)
 
-                If oOutputConfig.Output = OutputConfig.OutputType.Analog Then
+                If oOutputConfig.Kind = OutputConfig.OutputType.Analog Then
                     SetBit(7, 1, True) '1 is analog enabled - 0 digital
                 Else
                     SetBit(7, 1, False)
                 End If
             Case 1
-                If oOutputConfig.Output = OutputConfig.OutputType.Analog Then
+                If oOutputConfig.Kind = OutputConfig.OutputType.Analog Then
                     TempByte = BitConverter.GetBytes(CUShort(oOutputConfig.HighCO2))
                     TempCOAmp = New Byte() {TempByte(1), TempByte(0)}
                     SetBit(7, 0, True)
@@ -267,18 +267,18 @@ Public Class IeSense
 
             'Read Analog or Digital
             If GetBit(ImageO5.Bytes, 7, 0) Then
-                Output1.Output = OutputConfig.OutputType.Analog
+                Output1.Kind = OutputConfig.OutputType.Analog
                 ' Analog output 1 stores HighCO2 directly at address 84.
                 Output1.HighCO2 = GetUInteger(ImageO1.Bytes, 4)
             Else
-                Output1.Output = OutputConfig.OutputType.Digital
+                Output1.Kind = OutputConfig.OutputType.Digital
             End If
 
             'Read Digital or Analog
             If GetBit(ImageO5.Bytes, 7, 1) Then
-                Output2.Output = OutputConfig.OutputType.Analog
+                Output2.Kind = OutputConfig.OutputType.Analog
             Else
-                Output2.Output = OutputConfig.OutputType.Digital
+                Output2.Kind = OutputConfig.OutputType.Digital
             End If
 
             'Read Relay Inverse

@@ -2,7 +2,6 @@ Imports System
 Imports System.IO
 Imports System.Net
 Imports System.Text
-Imports ComLibrary.CommonInterface
 Imports ComLibrary.CommonInterface.Location
 Imports ComLibrary
 

@@ -1,6 +1,5 @@
 Imports System.Threading
 Imports System.Reflection
-Imports ComLibrary.CommonInterface
 ''' <summary>
 ''' Dispatches commands provided by his implementation and 
 ''' ensures thread safety
