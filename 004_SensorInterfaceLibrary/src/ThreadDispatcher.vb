@@ -220,6 +220,7 @@ Public Class ThreadDispatcher
     ''' A method that looks for the next task
     ''' </summary>
     Private Sub LookforWork()
+        Dim Job As TaskAttributes
         While True
             ' A job ends only when its sensor method raises TaskCompleted or TaskFailure, or when
             ' DoWork rejects it. Until then no further job starts.
@@ -228,9 +229,12 @@ Public Class ThreadDispatcher
                     ' This is the only place that dequeues, so the unlocked Count check above
                     ' still holds here.
                     _CurrentJob = _JobQueue.Dequeue
+                    Job = _CurrentJob
                 End SyncLock
+                ' The job is handed to DoWork, since a "Poll" completion may clear _CurrentJob
+                ' before DoWork reads it.
                 _WorkerThread = New Thread(AddressOf DoWork)
-                _WorkerThread.Start()
+                _WorkerThread.Start(Job)
             End If
             If _RunningStatus = False Then Exit Sub
             Thread.Sleep(50)
@@ -240,48 +244,48 @@ Public Class ThreadDispatcher
     ''' <summary>
     ''' A method that performs the work passed to it by LookForWork. No need to call this method.
     ''' </summary>
-    Private Sub DoWork()
+    Private Sub DoWork(ByVal Job As TaskAttributes)
         ' GetMethod matches a public method by exact, case-sensitive name, and an overloaded name
         ' throws AmbiguousMatchException.
-        Dim Task As MethodInfo = _oSensorType.GetMethod(_CurrentJob.TaskToComplete)
-        If Task IsNot Nothing And _CurrentJob IsNot Nothing Then
+        Dim Task As MethodInfo = _oSensorType.GetMethod(Job.TaskToComplete)
+        If Task IsNot Nothing And Job IsNot Nothing Then
             ' The casts keep the same object, and Invoke dispatches on its runtime type.
             Select Case MeterID
                 Case 54
-                    Task.Invoke(CType(_SensorInterface, IK22), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK22), Job.Value)
                 Case 44
-                    Task.Invoke(CType(_SensorInterface, IK22), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK22), Job.Value)
                 Case 105
-                    Task.Invoke(CType(_SensorInterface, IK22PWM), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK22PWM), Job.Value)
                 Case 41
-                    Task.Invoke(CType(_SensorInterface, IK22PWM), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK22PWM), Job.Value)
                 Case &H24
-                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
                 Case 127
-                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
                 Case 102
-                    Task.Invoke(CType(_SensorInterface, IK30), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
                 Case 81
-                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
                 Case 85
-                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
                 Case &H50
-                    Task.Invoke(CType(_SensorInterface, IK33ICB), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33ICB), Job.Value)
                 Case 110
-                    Task.Invoke(CType(_SensorInterface, IK33ICB), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33ICB), Job.Value)
                 Case &H4F
-                    Task.Invoke(CType(_SensorInterface, IeSense), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IeSense), Job.Value)
                 Case 98
-                    Task.Invoke(CType(_SensorInterface, IeSense), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IeSense), Job.Value)
                 Case 106
-                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
                 Case 93
-                    Task.Invoke(CType(_SensorInterface, IK33), _CurrentJob.Value)
+                    Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
             End Select
         Else
             ' Unknown task names are reported as TaskNotValid and the slot is cleared so the next
             ' job can start.
-            Dim eventargs As New TaskErrorEventArgs(_CurrentJob.TaskToComplete, TaskErrorEventArgs.TaskErrorEnum.TaskNotValid)
+            Dim eventargs As New TaskErrorEventArgs(Job.TaskToComplete, TaskErrorEventArgs.TaskErrorEnum.TaskNotValid)
             RaiseEvent TaskFailure(Me, eventargs)
             _CurrentJob = Nothing
         End If
