@@ -43,6 +43,72 @@ Public Class IK33
         MyBase.New(Bridge)
     End Sub
 
+    ''' <summary>
+    ''' Reads back what IK33's own setters write, high byte first, then raises the "Poll"
+    ''' completion. Temp, RH, Jumper, Analog1, VBatt and MeterConfig have no register here and stay
+    ''' as they are.
+    ''' </summary>
+    Public Overrides Sub Poll()
+        MyBase.Poll()
+
+        ABC = GetInteger(ReadBlock(64, ComLibrary.CommonInterface.Location.None, 2), 0)
+        Dim Bits() As Byte = ReadBlock(6, ComLibrary.CommonInterface.Location.None, 1)
+        ' A set bit means off, as UpdateHeart and UpdatePump write it.
+        HeartEnabled = Not GetBit(Bits, 0, 0)
+        PumpEnabled = Not GetBit(Bits, 0, 1)
+
+        ' Registers 160 to 175.
+        Dim Alarms() As Byte = ReadBlock(160, ComLibrary.CommonInterface.Location.None, 0)
+        HeartBeat = Alarms(2)
+        PumpPeriod = Alarms(3)
+        TempLow = GetInteger(Alarms, 4)
+        TempHigh = GetInteger(Alarms, 6)
+        CO2High = GetInteger(Alarms, 12)
+
+        ' Registers 176 to 199: the log period and the four LEDs.
+        Dim Settings() As Byte = ReadBlock(176, ComLibrary.CommonInterface.Location.None, 0).Concat(ReadBlock(192, ComLibrary.CommonInterface.Location.None, 8)).ToArray()
+        LogPeriod = Settings(0) * 65536 + Settings(1) * 256 + Settings(2)
+        LEDOne = ReadLED(Settings, 180 - 176)
+        LEDTwo = ReadLED(Settings, 185 - 176)
+        LEDThree = ReadLED(Settings, 190 - 176)
+        LEDFour = ReadLED(Settings, 195 - 176)
+
+        WarmupPeriod = ReadBlock(572, ComLibrary.CommonInterface.Location.None, 1)(0)
+
+        ' The seconds that SyncTime writes, counted from the same base date.
+        Dim Clock() As Byte = ReadBlock(101, ComLibrary.CommonInterface.Location.User, 4)
+        SecTime = Clock(0) * 16777216.0 + Clock(1) * 65536.0 + Clock(2) * 256.0 + Clock(3)
+        Time = New DateTime(2000, 1, 1, 1, 0, 0).AddSeconds(SecTime)
+
+        Dim evntComplete As New TaskCompleteEventArgs("Poll")
+        CompleteEventRaiser(Me, evntComplete)
+    End Sub
+
+    Private Function ReadBlock(ByVal Address As Integer, ByVal From As ComLibrary.CommonInterface.Location, ByVal NumBytes As Integer) As Byte()
+        Dim response As New ComLibrary.Response
+        Do Until response.Code = ComLibrary.Response.ECode.Success
+            response = TheBridge.GetData(Address, From, NumBytes)
+        Loop
+        Return response.Bytes
+    End Function
+
+    ''' <summary>
+    ''' The inverse of Save_LED: shape and input, then low and high CO2, multiplied back by 10 on
+    ''' the BLG models where Save_LED divides by 10.
+    ''' </summary>
+    Private Function ReadLED(ByVal Bytes() As Byte, ByVal Offset As Integer) As LEDOutput
+        Dim LED As New LEDOutput
+        LED.GShape = Bytes(Offset) \ 16
+        LED.SInput = Bytes(Offset) Mod 16
+        LED.LowCO2 = GetInteger(Bytes, Offset + 1)
+        LED.HighCO2 = GetInteger(Bytes, Offset + 3)
+        If (_MeterID = ThreadDispatcher.SensorType.K33BLG Or _MeterID = ThreadDispatcher.SensorType.K33BLGNEW) And LED.SInput = LEDOutput.Input.CO2 Then
+            LED.LowCO2 *= 10
+            LED.HighCO2 *= 10
+        End If
+        Return LED
+    End Function
+
     Public Sub Save_LED(ByRef LEDNum As Integer, ByRef oLEDOutput As LEDOutput)
         Try
             Dim intarr(1) As Byte

@@ -199,7 +199,7 @@ Public Class IK33ICB : Inherits SensorWorker
         ' (low voltage), matching the writes in Save_Output.
         Output2.LowCO2 = GetInteger(resp2.Bytes, 0) * 10
         Output2.HighCO2 = GetInteger(resp2.Bytes, 2) * 10 + Output2.LowCO2
-        Output2.HighVoltage = CInt(GetInteger(resp2.Bytes, 6) / 16383 * 5)
+        Output2.HighVoltage = GetInteger(resp2.Bytes, 6) / 16383 * 5
         Output2.LowVoltage = GetInteger(resp2.Bytes, 8) / 16383 * 5
     End Sub
     ''' <summary>
