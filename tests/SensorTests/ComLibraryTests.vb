@@ -1,0 +1,83 @@
+Imports System.IO
+Imports ComLibrary.CommonInterface.Location
+
+Public Class ComLibraryTests
+
+    <Fact>
+    Public Sub Bridge_ReportsItsBridges_MovesBytes_AndReportsErrors()
+        Dim added As New List(Of BridgeInfo), removed As New List(Of String), errors As New List(Of String)
+        Environment.SetEnvironmentVariable("SENSOR_IMAGE", Path.GetTempFileName())
+        File.Copy(SensorLine.Image("K30"), Environment.GetEnvironmentVariable("SENSOR_IMAGE"), True)
+        Dim bridge As New BridgeI
+        AddHandler bridge.AddBridgeEvent, Sub(info) added.Add(info)
+        AddHandler bridge.RemoveBridgeEvent, Sub(id) removed.Add(id)
+        AddHandler bridge.ShowError, Sub(message) errors.Add(message)
+        Assert.True(bridge.Connect())
+        Assert.False(bridge.Connect())
+        SensorLine.WaitFor(Function() added.Count = 1)
+        Assert.Equal("USB2IIC-STAND-IN  Version: 1.0 (stand-in)", added(0).ToString())
+
+        bridge.Set_Active_Bridge(New BridgeInfo("USB2IIC-OTHER", ""))
+        Assert.Equal(2, errors.Count)
+        Assert.Contains("No bridge", errors(0))
+
+        bridge.Set_Active_Bridge(added(0))
+        Assert.Equal(2, errors.Count)
+        Assert.Equal(New Byte() {0, 0, &H30, 1, 0, 0, &H24}, bridge.GetData(40, RAM, 7).Bytes)
+        Dim block0 As Response = bridge.GetData(0, EEPROM)
+        Assert.Equal(Response.ECode.Success, block0.Code)
+        Assert.Equal(16, block0.Bytes.Length)
+        Assert.Equal(&H68, block0.Bytes(0))
+
+        Dim block As Byte() = Enumerable.Range(1, 16).Select(Function(i) CByte(i)).ToArray()
+        Assert.Equal(Response.ECode.Success, bridge.SendData(&H300, EEPROM, block).Code)
+        Assert.Equal(block, bridge.GetData(&H300, EEPROM, 0).Bytes)
+        bridge.SendData(&H120, RAM, New Byte() {9, 8, 7})
+        Assert.Equal(New Byte() {9, 8, 7}, bridge.GetData(&H120, RAM, 3).Bytes)
+        Assert.Equal(New Byte() {0, 0, 0}, bridge.GetData(&H120, EEPROM, 3).Bytes)
+
+        File.Move(Environment.GetEnvironmentVariable("SENSOR_IMAGE"), Environment.GetEnvironmentVariable("SENSOR_IMAGE") & ".away")
+        SensorLine.WaitFor(Function() removed.Count = 1)
+        Assert.Equal("USB2IIC-STAND-IN", removed(0))
+        bridge.Disconnect()
+    End Sub
+
+    <Fact>
+    Public Sub Uart_ConnectsReadsAndWrites_AndRefusesAMissingPort()
+        Using line As New SensorLine("K30")
+            Dim uart As UARTInterface = line.Transport
+            Assert.True(uart.Connected)
+            Assert.Equal(New Byte() {0, 0, &H30, 1, 0, 0, &H24}, uart.GetData(40, RAM, 7).Bytes)
+            Assert.Equal(16, uart.GetData(0, EEPROM).Bytes.Length)
+            Assert.Equal(Response.ECode.Success, uart.SendData(&H300, EEPROM, New Byte() {1, 2, 3, 4}).Code)
+            Assert.Equal(New Byte() {1, 2, 3, 4}, uart.GetData(&H300, EEPROM, 4).Bytes)
+            Assert.Equal(New Byte() {0, 0, 0, 0}, uart.GetData(&H300, RAM, 4).Bytes)
+            uart.Disconnect()
+            Assert.False(uart.Connected)
+            Assert.Equal(Response.ECode.NoBridge, uart.GetData(40, RAM, 7).Code)
+        End Using
+
+        Dim missing As New UARTInterface
+        missing._portName = "/nonexistent/tty"
+        Assert.False(missing.Connect())
+        Assert.False(missing.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub Uart_AutoSense_ShowsItsMessage_AndFindsNoPortWithoutWmi()
+        ' The message box is closed as soon as it shows.
+        Dim closer As New Windows.Forms.Timer With {.Interval = 300}
+        Dim buttons As String = Nothing
+        AddHandler closer.Tick, Sub()
+                                    For Each form As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
+                                        buttons = String.Join(" ", form.Controls.Cast(Of Windows.Forms.Control)().Select(Function(c) c.Text))
+                                        form.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Dim ports As List(Of String) = New UARTInterface().AutoSense()
+        closer.Stop()
+        Assert.Equal("OK", buttons)
+        Assert.Empty(ports)
+    End Sub
+End Class
