@@ -1,0 +1,81 @@
+Imports System.Reflection
+Imports System.Threading
+
+Public Class DispatcherTests
+
+    Private Shared Function ThreadOf(ByVal dispatcher As ThreadDispatcher, ByVal name As String) As Thread
+        Return GetType(ThreadDispatcher).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dispatcher)
+    End Function
+
+    <Fact>
+    Public Sub Dispatcher_IdentifiesTheSensor_AndPicksTheWorkerForEachMeterIdGroup()
+        Dim expected As New Dictionary(Of String, Type) From {
+            {"K22LO", GetType(IK22)}, {"K22PWM", GetType(IK22PWM)}, {"K30", GetType(IK30)},
+            {"K33BLG", GetType(IK33)}, {"K33ICB", GetType(IK33ICB)}, {"eSense", GetType(IeSense)}}
+        For Each pair In expected
+            Using line As New SensorLine(pair.Key)
+                Dim dispatcher As New ThreadDispatcher(line.Transport)
+                Assert.Equal(pair.Key, dispatcher.MeterID.ToString())
+                Assert.IsType(pair.Value, dispatcher._SensorInterface)
+                Assert.Equal(BitConverter.ToString(line.Read(40, CommonInterface.Location.RAM, 4)), dispatcher._SensorInterface.Serial)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Dispatcher_RunsQueuedJobs_RejectsUnknownTasks_AndStops()
+        Using line As New SensorLine("K30", bridge:=True)
+            Dim dispatcher As New ThreadDispatcher(line.Transport)
+            Dim completed As New List(Of String), failed As New List(Of TaskErrorEventArgs)
+            AddHandler dispatcher.TaskCompleted, Sub(s, e)
+                                                     SyncLock completed
+                                                         completed.Add(e.Task)
+                                                     End SyncLock
+                                                 End Sub
+            AddHandler dispatcher.TaskFailure, Sub(s, e) failed.Add(e)
+            dispatcher.AddJob(New TaskAttributes("SaveABC", New Object() {0, 12, 250}))
+            dispatcher.AddJob(New TaskAttributes("NoSuchTask"))
+            Assert.Equal(2, dispatcher.JobCount)
+            Assert.False(dispatcher.Busy)
+
+            dispatcher.Start()
+            Try
+            SensorLine.WaitFor(Function() failed.Count = 1)
+            Assert.Equal("NoSuchTask", failed(0).Task)
+            Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.TaskNotValid, failed(0).TaskError)
+            Dim worker As IK30 = dispatcher._SensorInterface
+            SensorLine.WaitFor(Function() worker.ABCInterval = 250 AndAlso worker.TimeSinceLast = 12)
+            Assert.Contains("SaveABC", completed)
+            Assert.Equal(0, dispatcher.JobCount)
+            Finally
+                dispatcher.StopTasks(True)
+            End Try
+            Assert.False(ThreadOf(dispatcher, "_SearcherThread").IsAlive)
+            Assert.False(ThreadOf(dispatcher, "_PollingThread").IsAlive)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Dispatcher_GoesOnAfterAK33JobThatRaisesNothing_AndForceStopClearsTheQueue()
+        Using line As New SensorLine("K33BLG")
+            Dim dispatcher As New ThreadDispatcher(line.Transport)
+            Dim completed As New List(Of String)
+            AddHandler dispatcher.TaskCompleted, Sub(s, e)
+                                                     SyncLock completed
+                                                         completed.Add(e.Task)
+                                                     End SyncLock
+                                                 End Sub
+            dispatcher.AddJob(New TaskAttributes("UpdateHeart", New Object() {False, CByte(9)}))
+            dispatcher.AddJob(New TaskAttributes("SetWarmUpPeriod", New Object() {CByte(45)}))
+            dispatcher.Start()
+            SensorLine.WaitFor(Function() completed.Contains("SetWarmUpPeriod"), 20)
+            Assert.Equal(New Byte() {9}, line.Read(162, CommonInterface.Location.EEPROM, 1))
+
+            dispatcher.AddJob(New TaskAttributes("SetWarmUpPeriod", New Object() {CByte(46)}))
+            dispatcher.AddJob(New TaskAttributes("SetWarmUpPeriod", New Object() {CByte(47)}))
+            dispatcher.ForceStop()
+            Assert.Equal(0, dispatcher.JobCount)
+            SensorLine.WaitFor(Function() Not ThreadOf(dispatcher, "_PollingThread").IsAlive AndAlso Not ThreadOf(dispatcher, "_SearcherThread").IsAlive)
+        End Using
+    End Sub
+End Class
