@@ -144,9 +144,9 @@ Public MustInherit Class SensorWorker
         End If
 
         'If the serial number hasn't been backed up before
-        If Not File.Exists("Backup\" & Serial) Then
+        If Not File.Exists(Path.Combine("Backup", Serial)) Then
             ' Create a file to write to.
-            Dim sw As StreamWriter = New StreamWriter("Backup\" & Serial)
+            Dim sw As StreamWriter = New StreamWriter(Path.Combine("Backup", Serial))
             Dim Response As Response
             Dim Location As Integer = 0
 
@@ -202,8 +202,8 @@ Public MustInherit Class SensorWorker
         Loop
         msg += "Backed up EEPROM data:" & vbNewLine
         ' Without a backup file nothing is written, but the completed event is still raised.
-        If File.Exists("Backup\" & Serial) Then
-            Dim sr As System.IO.StreamReader = New System.IO.StreamReader("Backup\" & Serial)
+        If File.Exists(Path.Combine("Backup", Serial)) Then
+            Dim sr As System.IO.StreamReader = New System.IO.StreamReader(Path.Combine("Backup", Serial))
             Dim line As String
             Dim column As Integer = 0
 
