@@ -73,7 +73,7 @@ Module Example
         If type.IsByRef Then type = type.GetElementType()
         If type.IsEnum Then Return [Enum].Parse(type, text)
         If type.IsPrimitive OrElse type Is GetType(String) Then Return Convert.ChangeType(text, type, Globalization.CultureInfo.InvariantCulture)
-        Dim value As Object = Activator.CreateInstance(type)
+        Dim value As ValueType = Activator.CreateInstance(type)
         For Each pair As String In text.Split("/"c)
             Dim field = type.GetField(pair.Split("="c)(0))
             field.SetValue(value, ConvertArgument(pair.Split("="c)(1), field.FieldType))

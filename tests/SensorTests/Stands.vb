@@ -67,7 +67,7 @@ Public Class SensorLine
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Transport.Disconnect()
-        If Socat IsNot Nothing Then Socat.Kill()
+        If Socat IsNot Nothing AndAlso Not Socat.HasExited Then Socat.Kill()
     End Sub
 End Class
 
