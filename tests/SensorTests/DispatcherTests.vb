@@ -26,13 +26,7 @@ Public Class DispatcherTests
     Public Sub Dispatcher_RunsQueuedJobs_RejectsUnknownTasks_AndStops()
         Using line As New SensorLine("K30", bridge:=True)
             Dim dispatcher As New ThreadDispatcher(line.Transport)
-            Dim completed As New List(Of String), failed As New List(Of TaskErrorEventArgs)
-            AddHandler dispatcher.TaskCompleted, Sub(s, e)
-                                                     SyncLock completed
-                                                         completed.Add(e.Task)
-                                                     End SyncLock
-                                                 End Sub
-            AddHandler dispatcher.TaskFailure, Sub(s, e) failed.Add(e)
+            Dim events As New Events(dispatcher)
             dispatcher.AddJob(New TaskAttributes("SaveABC", New Object() {0, 12, 250}))
             dispatcher.AddJob(New TaskAttributes("NoSuchTask"))
             Assert.Equal(2, dispatcher.JobCount)
@@ -40,12 +34,12 @@ Public Class DispatcherTests
 
             dispatcher.Start()
             Try
-            SensorLine.WaitFor(Function() failed.Count = 1)
-            Assert.Equal("NoSuchTask", failed(0).Task)
-            Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.TaskNotValid, failed(0).TaskError)
+            SensorLine.WaitFor(Function() events.Failed.Count = 1)
+            Assert.Equal("NoSuchTask", events.Failed(0).Task)
+            Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.TaskNotValid, events.Failed(0).TaskError)
             Dim worker As IK30 = dispatcher._SensorInterface
             SensorLine.WaitFor(Function() worker.ABCInterval = 250 AndAlso worker.TimeSinceLast = 12)
-            Assert.Contains("SaveABC", completed)
+            Assert.Contains("SaveABC", events.Completed)
             Assert.Equal(0, dispatcher.JobCount)
             Finally
                 dispatcher.StopTasks(True)
@@ -59,16 +53,11 @@ Public Class DispatcherTests
     Public Sub Dispatcher_GoesOnAfterAK33JobThatRaisesNothing_AndForceStopClearsTheQueue()
         Using line As New SensorLine("K33BLG")
             Dim dispatcher As New ThreadDispatcher(line.Transport)
-            Dim completed As New List(Of String)
-            AddHandler dispatcher.TaskCompleted, Sub(s, e)
-                                                     SyncLock completed
-                                                         completed.Add(e.Task)
-                                                     End SyncLock
-                                                 End Sub
+            Dim events As New Events(dispatcher)
             dispatcher.AddJob(New TaskAttributes("UpdateHeart", New Object() {False, CByte(9)}))
             dispatcher.AddJob(New TaskAttributes("SetWarmUpPeriod", New Object() {CByte(45)}))
             dispatcher.Start()
-            SensorLine.WaitFor(Function() completed.Contains("SetWarmUpPeriod"), 20)
+            SensorLine.WaitFor(Function() events.Completed.Contains("SetWarmUpPeriod"), 20)
             Assert.Equal(New Byte() {9}, line.Read(162, CommonInterface.Location.EEPROM, 1))
 
             dispatcher.AddJob(New TaskAttributes("SetWarmUpPeriod", New Object() {CByte(46)}))

@@ -9,10 +9,6 @@ Public Class K33Tests
     Private Shared ReadOnly Base As New DateTime(2000, 1, 1, 1, 0, 0)
     Private Shared ReadOnly LogStart As Date = Base.AddSeconds(&H1E1A3000)
 
-    Private Shared Function Join(ByVal ParamArray values() As Object) As String
-        Return String.Join(",", values)
-    End Function
-
     Private Shared Function LED(ByVal shape As Shape, ByVal input As Input, ByVal low As Integer, ByVal high As Integer) As LEDOutput
         Return New LEDOutput With {.GShape = shape, .SInput = input, .LowCO2 = low, .HighCO2 = high}
     End Function
@@ -29,7 +25,7 @@ Public Class K33Tests
             Dim worker As New IK33(line.Transport)
             Dim events As New Events(worker)
             worker.Poll()
-            Assert.Equal("300,5,True,10,False,10,40,1000,3600,30", Join(worker.ABC, worker.HeartBeat, worker.HeartEnabled, worker.PumpPeriod, worker.PumpEnabled, worker.TempLow, worker.TempHigh, worker.CO2High, worker.LogPeriod, worker.WarmupPeriod))
+            Assert.Equal("300,5,True,10,False,10,40,1000,3600,30", Events.Join(worker.ABC, worker.HeartBeat, worker.HeartEnabled, worker.PumpPeriod, worker.PumpEnabled, worker.TempLow, worker.TempHigh, worker.CO2High, worker.LogPeriod, worker.WarmupPeriod))
             Assert.Equal(LogStart.AddSeconds(7200), worker.Time)
             Assert.Equal({LED(Shape.One, Input.CO2, 400, 800), LED(Shape.Two, Input.CO2, 800, 1000), LED(Shape.Three, Input.Temp, 100, 200), LED(Shape.Four, Input.Temp, 0, 30)},
                          {worker.LEDOne, worker.LEDTwo, worker.LEDThree, worker.LEDFour})
@@ -53,7 +49,7 @@ Public Class K33Tests
             Dim synced As Date = Now
             worker.Poll()
 
-            Assert.Equal("400,9,False,20,True,5,35,1200,70000,45", Join(worker.ABC, worker.HeartBeat, worker.HeartEnabled, worker.PumpPeriod, worker.PumpEnabled, worker.TempLow, worker.TempHigh, worker.CO2High, worker.LogPeriod, worker.WarmupPeriod))
+            Assert.Equal("400,9,False,20,True,5,35,1200,70000,45", Events.Join(worker.ABC, worker.HeartBeat, worker.HeartEnabled, worker.PumpPeriod, worker.PumpEnabled, worker.TempLow, worker.TempHigh, worker.CO2High, worker.LogPeriod, worker.WarmupPeriod))
             Assert.Equal(leds, {worker.LEDOne, worker.LEDTwo, worker.LEDThree, worker.LEDFour})
             Assert.InRange(worker.Time, synced.AddSeconds(-2), synced.AddSeconds(1))
             Assert.Equal(New String() {"Poll", "SetABC", "SetAlarms", "SetSleepPeriod", "SetWarmUpPeriod", "Save_LED", "Save_LED", "Save_LED", "Save_LED", "SyncTime", "Poll"}, events.Completed)
@@ -71,13 +67,13 @@ Public Class K33Tests
             Dim first As Log = worker.Logs(0), second As Log = worker.Logs(1)
             Assert.Equal(LogStart, first.StartTime)
             Assert.Equal("00-00-81-01 - " & LogStart.ToString() & " - " & LogStart.AddSeconds(180).ToString() & " :3 data points", first.ToString())
-            Assert.Equal("420,430,440", Join(first.Records.Select(Function(r) r.CO2).ToArray()))
-            Assert.Equal("25,25.1,25.2", Join(first.Records.Select(Function(r) r.Temp).ToArray()))
-            Assert.Equal("50,50.1,50.2", Join(first.Records.Select(Function(r) r.RH).ToArray()))
+            Assert.Equal("420,430,440", Events.Join(first.Records.Select(Function(r) r.CO2).ToArray()))
+            Assert.Equal("25,25.1,25.2", Events.Join(first.Records.Select(Function(r) r.Temp).ToArray()))
+            Assert.Equal("50,50.1,50.2", Events.Join(first.Records.Select(Function(r) r.RH).ToArray()))
             Assert.Equal(LogStart.AddSeconds(60), first.Records(1).Timestamp)
             ' The session after the power-up record has no start and no end record.
             Assert.Equal(LogStart.AddSeconds(3600), second.StartTime)
-            Assert.Equal("500,510", Join(second.Records.Select(Function(r) r.CO2).ToArray()))
+            Assert.Equal("500,510", Events.Join(second.Records.Select(Function(r) r.CO2).ToArray()))
             Assert.Equal(New Byte() {12}, line.Read(516, EEPROM, 1))
             Assert.Contains("Last record found", File.ReadAllText("LogDownloadDebug.txt"))
             Assert.Contains("Powerup Record Found", File.ReadAllText("LogParseDebug.txt"))
@@ -95,9 +91,9 @@ Public Class K33Tests
             worker.GetLogs(True)
             Assert.Equal(2, worker.Logs.Count)
             Assert.Equal(LogStart.AddSeconds(100), worker.Logs(0).StartTime)
-            Assert.Equal("600", Join(worker.Logs(0).Records.Select(Function(r) r.CO2).ToArray()))
+            Assert.Equal("600", Events.Join(worker.Logs(0).Records.Select(Function(r) r.CO2).ToArray()))
             Assert.Equal(LogStart.AddSeconds(200), worker.Logs(1).StartTime)
-            Assert.Equal("610", Join(worker.Logs(1).Records.Select(Function(r) r.CO2).ToArray()))
+            Assert.Equal("610", Events.Join(worker.Logs(1).Records.Select(Function(r) r.CO2).ToArray()))
             Assert.Contains("Unexpected record type-55 ", File.ReadAllText("LogParseDebug.txt"))
 
             Dim buffer As List(Of Byte()) = GetType(IK33).GetField("LogBuffer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(worker)
@@ -118,7 +114,7 @@ Public Class K33Tests
             worker.Jumper = True
             worker.ClearLogs()
             worker.QuickClearLogs()
-            Assert.Equal("ClearLogs RemoveJumper,ClearLogs RemoveJumper", Join(events.Failed.Select(Function(e) e.Task & " " & e.TaskError.ToString()).ToArray()))
+            Assert.Equal("ClearLogs RemoveJumper,ClearLogs RemoveJumper", Events.Join(events.Failed.Select(Function(e) e.Task & " " & e.TaskError.ToString()).ToArray()))
             Assert.Equal(log, line.Read(&H210, EEPROM, 16))
             Assert.Equal(New Byte() {7}, line.Read(516, EEPROM, 1))
 

@@ -83,6 +83,16 @@ Public Class Events
         AddHandler worker.TaskUpdate, Sub(s, e) SyncLockAdd(Updates, CInt(e.PercentComplete))
     End Sub
 
+    Public Sub New(ByVal dispatcher As ThreadDispatcher)
+        AddHandler dispatcher.TaskCompleted, Sub(s, e) SyncLockAdd(Completed, e.Task)
+        AddHandler dispatcher.TaskFailure, Sub(s, e) SyncLockAdd(Failed, e)
+        AddHandler dispatcher.TaskUpdate, Sub(s, e) SyncLockAdd(Updates, CInt(e.PercentComplete))
+    End Sub
+
+    Public Shared Function Join(ByVal ParamArray values() As Object) As String
+        Return String.Join(",", values)
+    End Function
+
     Private Shared Sub SyncLockAdd(Of T)(ByVal list As List(Of T), ByVal item As T)
         SyncLock list
             list.Add(item)

@@ -4,10 +4,6 @@ Imports Kind = SensorInterfaceLibrary.OutputConfig.OutputType
 ''' <summary>Each worker's settings: what its setters write comes back through Poll.</summary>
 Public Class WorkerSettingsTests
 
-    Private Shared Function Join(ByVal ParamArray values() As Object) As String
-        Return String.Join(",", values)
-    End Function
-
     Private Shared Function Output(ByVal type As Kind, ByVal low As Integer, ByVal high As Integer, Optional ByVal lowVolts As Double = 0, Optional ByVal highVolts As Double = 0) As OutputConfig
         Return New OutputConfig With {.Kind = type, .LowCO2 = low, .HighCO2 = high, .LowVoltage = lowVolts, .HighVoltage = highVolts}
     End Function
@@ -27,11 +23,11 @@ Public Class WorkerSettingsTests
             Dim worker As New IK22PWM(line.Transport)
             Dim events As New Events(worker)
             worker.Poll()
-            Assert.Equal("False,True,100,40,300,24", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("False,True,100,40,300,24", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
             worker.SaveFrac(77, True, False)
             worker.SaveABC(0, 12, 250)
             worker.Poll()
-            Assert.Equal("True,False,77,250,12", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("True,False,77,250,12", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
             Assert.Equal(New String() {"Poll", "SaveABC", "Poll"}, events.Completed)
         End Using
     End Sub
@@ -42,7 +38,7 @@ Public Class WorkerSettingsTests
             Dim worker As New IK30(line.Transport)
             Dim events As New Events(worker)
             worker.Poll()
-            Assert.Equal("False,True,100,50,300,24", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("False,True,100,50,300,24", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
             Assert.Equal(Output(Kind.Analog, 400, 2000, 0, 10), worker.Output1)
             Assert.Equal(Output(Kind.Analog, 300, 2300, 0, 5), worker.Output2)
 
@@ -54,7 +50,7 @@ Public Class WorkerSettingsTests
             worker.Save_Output(Output(0, 700, 900), 3)
             worker.Save_Output(Output(0, 1100, 1300), 4)
             worker.Poll()
-            Assert.Equal("True,False,60,250,12", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("True,False,60,250,12", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
             Assert.Equal(Output(Kind.Digital, 500, 1500, 2.5, 7.5), worker.Output1)
             Assert.Equal(Output(Kind.Analog, 600, 1600, 1.25, 3.75), worker.Output2)
             Assert.Equal({700, 900, 1100, 1300}, {worker.Output3.LowCO2, worker.Output3.HighCO2, worker.Output4.LowCO2, worker.Output4.HighCO2})
@@ -72,14 +68,14 @@ Public Class WorkerSettingsTests
             Dim worker As New IK33ICB(line.Transport)
             Dim events As New Events(worker)
             worker.Poll()
-            Assert.Equal("420,True,False,80,30,180,100,10,40", Join(worker.CO2, worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.ABCLimit, worker.ABCTime, worker.ABCSample))
+            Assert.Equal("420,True,False,80,30,180,100,10,40", Events.Join(worker.CO2, worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.ABCLimit, worker.ABCTime, worker.ABCSample))
             Assert.Equal(New OutputConfig With {.Kind = Kind.PWM, .LowCO2 = 400, .HighCO2 = 2000, .LongPulse = 8, .ShortPulse = 2, .PulsePeriod = 10}, worker.Output1)
 
             worker.SaveFrac(70, False, True)
             worker.SaveABC(45, 12, 200, 150)
             worker.Save_Output(Output(Kind.Analog, 0, 1500, 0.5, 2.5), 2)
             worker.Poll()
-            Assert.Equal("False,True,70,200,150,12,45", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.ABCLimit, worker.ABCTime, worker.ABCSample))
+            Assert.Equal("False,True,70,200,150,12,45", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.ABCLimit, worker.ABCTime, worker.ABCSample))
             Assert.Equal(Kind.Analog, worker.Output2.Kind)
             Assert.Equal(1500, worker.Output2.HighCO2)
             Assert.Equal(2.5, worker.Output2.HighVoltage, 3)
@@ -108,7 +104,7 @@ Public Class WorkerSettingsTests
             Dim worker As New IeSense(line.Transport)
             Dim events As New Events(worker)
             worker.Poll()
-            Assert.Equal("True,True,90,60,200,48", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("True,True,90,60,200,48", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.CurrentFrac, worker.ABCInterval, worker.TimeSinceLast))
             Assert.Equal({400, 2000, 800, 1000, 1000, 1500, 1200, 1500, 600, 1500}, {worker.Output1.LowCO2, worker.Output1.HighCO2, worker.Output2.LowCO2, worker.Output2.HighCO2,
                 worker.Output3.LowCO2, worker.Output3.HighCO2, worker.Output4.LowCO2, worker.Output4.HighCO2, worker.Output5.LowCO2, worker.Output5.HighCO2})
             Assert.Equal(120, worker.Output2.MutePeriod)
@@ -122,7 +118,7 @@ Public Class WorkerSettingsTests
             worker.Save_Output(New OutputConfig With {.LowCO2 = 1200, .HighCO2 = 1800, .Inversed = False}, 4)
             worker.Save_Output(Output(0, 700, 1600), 5)
             worker.Poll()
-            Assert.Equal("False,False,33,150,6", Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
+            Assert.Equal("False,False,33,150,6", Events.Join(worker.Frac, worker.DynamicFrac, worker.StaticFracValue, worker.ABCInterval, worker.TimeSinceLast))
             Assert.Equal({500, 1500, 600, 900, 1000, 1400, 1200, 1800, 700, 1600}, {worker.Output1.LowCO2, worker.Output1.HighCO2, worker.Output2.LowCO2, worker.Output2.HighCO2,
                 worker.Output3.LowCO2, worker.Output3.HighCO2, worker.Output4.LowCO2, worker.Output4.HighCO2, worker.Output5.LowCO2, worker.Output5.HighCO2})
             Assert.Equal(5.0, worker.Output1.HighVoltage, 3)
