@@ -72,20 +72,21 @@ namespace USB2IIC
         public object GetBridgeVersion(string BridgeID, out object Version)
         {
             Version = "1.0 (stand-in)";
-            return Status(BridgeID);
+            return Status(BridgeID, 0x7F, sensor);
         }
 
         public void AbortTransfer() { }
 
-        public object SetPower(string BridgeID, int Power) => Status(BridgeID);
+        public object SetPower(string BridgeID, int Power) => Status(BridgeID, 0x7F, sensor);
 
-        public object SetSpeed(string BridgeID, int Speed) => Status(BridgeID);
+        public object SetSpeed(string BridgeID, int Speed) => Status(BridgeID, 0x7F, sensor);
 
-        public object ResetBridge(string BridgeID) => Status(BridgeID);
+        public object ResetBridge(string BridgeID) => Status(BridgeID, 0x7F, sensor);
 
         public object SendIICdata(string BridgeID, int DeviceAddress, object Data)
         {
-            int status = Status(BridgeID, DeviceAddress);
+            SensorMemory memory = sensor;
+            int status = Status(BridgeID, DeviceAddress, memory);
             if (status != Success) return status;
             var frame = (byte[])Data;
             answer = null;
@@ -94,12 +95,12 @@ namespace USB2IIC
             bool eeprom = command == 0x30 || command == 0x40;
             if (command == 0x10 || command == 0x30)
             {
-                sensor.Write(eeprom, address, frame, 3, frame.Length - 4);
+                memory.Write(eeprom, address, frame, 3, frame.Length - 4);
                 answer = new byte[] { (byte)(command + 1), 0, (byte)(command + 1) };
             }
             else if (command == 0x20 || command == 0x40)
             {
-                byte[] data = sensor.Read(eeprom, address, count == 0 ? 16 : count);
+                byte[] data = memory.Read(eeprom, address, count == 0 ? 16 : count);
                 answer = new[] { (byte)(command + 1) }.Concat(data).Concat(new byte[1]).ToArray();
                 answer[answer.Length - 1] = Sum(answer, answer.Length - 1);
             }
@@ -109,7 +110,7 @@ namespace USB2IIC
         public int ReadIICdata(string BridgeID, int DeviceAddress, int DataLen, out object DataIn)
         {
             DataIn = answer;
-            int status = Status(BridgeID, DeviceAddress);
+            int status = Status(BridgeID, DeviceAddress, sensor);
             return status != Success || answer != null ? status : NoAnswer;
         }
 
@@ -125,9 +126,8 @@ namespace USB2IIC
             }
         }
 
-        int Status(string id, int device = 0x7F)
+        static int Status(string id, int device, SensorMemory memory)
         {
-            SensorMemory memory = sensor;
             if (id != BridgeID || memory == null) return NoBridge;
             return device == 0x7F || device == memory.Eeprom[0] ? Success : NoAcknowledge;
         }
