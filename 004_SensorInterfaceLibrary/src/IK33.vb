@@ -185,8 +185,8 @@ Public Class IK33
             ' Each pass writes 16 bytes of &HFF. Starting at &H210, the last block starts at
             ' &HFF00 and ends exactly at &HFF0F.
             For i = StartMemPos To &HFF0F Step 16
-                ' Example: i = &H8000 (32768) reports 51 percent.
-                Dim percent As Integer = CInt(i / 64767 * 100)
+                ' Example: i = &H8000 (32768) reports 50 percent.
+                Dim percent As Integer = CInt((i - StartMemPos) / 64767 * 100)
                 Dim evntnew As New TaskProgressUpdateEventArgs("ClearLogs", percent)
                 UpdateEventRaiser(Me, evntnew)
                 SyncLock TheBridge
@@ -277,7 +277,7 @@ Public Class IK33
             ' The step matches the 12-byte record size. The first record starting with &HF0 ends
             ' the download and is not stored.
             For i = StartMemPos To &HFF0F Step 12
-                Dim percent As Integer = CInt(i / 64767 * 100)
+                Dim percent As Integer = CInt((i - StartMemPos) / 64767 * 100)
                 Dim evntnew As New TaskProgressUpdateEventArgs("GetLogs", percent)
                 UpdateEventRaiser(Me, evntnew)
 

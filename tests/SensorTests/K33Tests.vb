@@ -63,6 +63,7 @@ Public Class K33Tests
             Dim events As New Events(worker)
             worker.GetLogs(True)
             Assert.Equal(New String() {"Poll", "GetLogs"}, events.Completed)
+            Assert.Equal(0, events.Updates.First())
             Assert.Equal(2, worker.Logs.Count)
             Dim first As Log = worker.Logs(0), second As Log = worker.Logs(1)
             Assert.Equal(LogStart, first.StartTime)
@@ -128,7 +129,8 @@ Public Class K33Tests
             Assert.Equal(Enumerable.Repeat(CByte(255), 16), line.Read(&H210, EEPROM, 16))
             Assert.Equal(Enumerable.Repeat(CByte(255), 16), line.Read(&HFF00, EEPROM, 16))
             Assert.Equal(New Byte() {0}, line.Read(&HFF10, EEPROM, 1))
-            Assert.InRange(events.Updates.Last(), 100, 101)
+            Assert.Equal(0, events.Updates.First())
+            Assert.Equal(100, events.Updates.Last())
             Assert.Equal(New String() {"Poll", "ClearLogs", "Poll", "ClearLogs"}, events.Completed)
         End Using
     End Sub
