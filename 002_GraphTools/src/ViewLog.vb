@@ -205,8 +205,11 @@ Public Class ViewLog
 
         If chk_show_line.Checked Then
             Dim cursorLine As ZedGraph.LineObj = mypane.GraphObjList("cursorLine")
-            ' The line's X is a fraction of the chart's width.
+            ' The line's X is a fraction of the chart's width; its Y spans the Y2 axis's scale, so
+            ' that it runs from the bottom of the chart to its top.
             cursorLine.Location.X = (e.X - mypane.Chart.Rect.Left) / mypane.Chart.Rect.Width
+            cursorLine.Location.Y = mypane.Y2Axis.Scale.Min
+            cursorLine.Location.Height = mypane.Y2Axis.Scale.Max - mypane.Y2Axis.Scale.Min
             cursorLine.IsVisible = True
             Graph.Refresh()
         End If

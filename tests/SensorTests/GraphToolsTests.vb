@@ -47,6 +47,10 @@ Public Class GraphToolsTests
             MoveMouse(view, reading)
             Assert.True(cursorLine.IsVisible)
             Assert.Equal((reading.X - pane.Chart.Rect.Left) / pane.Chart.Rect.Width, cursorLine.Location.X, 1)
+            Dim ends As Drawing.PointF() = {cursorLine.Location.TransformTopLeft(pane), cursorLine.Location.TransformBottomRight(pane)}
+            Assert.All(ends, Sub(p) Assert.InRange(p.X, pane.Chart.Rect.Left, pane.Chart.Rect.Right))
+            Assert.Equal(pane.Chart.Rect.Bottom, ends.Max(Function(p) p.Y), 1.0)
+            Assert.Equal(pane.Chart.Rect.Top, ends.Min(Function(p) p.Y), 1.0)
             Find(Of CheckBox)(view, "chk_show_line").Checked = False
             Assert.False(cursorLine.IsVisible)
 
