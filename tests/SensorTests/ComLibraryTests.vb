@@ -64,7 +64,14 @@ Public Class ComLibraryTests
     End Sub
 
     <Fact>
-    Public Sub Uart_AutoSense_ShowsItsMessage_AndFindsNoPortWithoutWmi()
+    Public Sub Uart_AutoSense_ListsTheFtdiPorts_AndShowsItsMessageWithoutThem()
+        ' A machine with an FTDI port and another serial port.
+        Dim sysfs As String = Path.Combine(Path.GetTempPath(), "sysfs-" & Guid.NewGuid().ToString())
+        For Each port In {"ttyUSB0 ftdi_sio", "ttyACM0 cdc_acm"}.Select(Function(p) p.Split(" "c))
+            Directory.CreateDirectory(Path.Combine(sysfs, "class", "tty", port(0), "device"))
+            Directory.CreateDirectory(Path.Combine(sysfs, "drivers", port(1)))
+            Process.Start("ln", "-s " & Path.Combine(sysfs, "drivers", port(1)) & " " & Path.Combine(sysfs, "class", "tty", port(0), "device", "driver")).WaitForExit()
+        Next
         ' The message box is closed as soon as it shows.
         Dim closer As New Windows.Forms.Timer With {.Interval = 300}
         Dim buttons As String = Nothing
@@ -75,9 +82,19 @@ Public Class ComLibraryTests
                                     Next
                                 End Sub
         closer.Start()
-        Dim ports As List(Of String) = New UARTInterface().AutoSense()
-        closer.Stop()
-        Assert.Equal("OK", buttons)
-        Assert.Empty(ports)
+        Try
+            Environment.SetEnvironmentVariable("SYSFS_ROOT", sysfs)
+            Assert.Equal({"/dev/ttyUSB0"}, New UARTInterface().AutoSense())
+            Assert.Null(buttons)
+
+            Environment.SetEnvironmentVariable("SYSFS_ROOT", Path.Combine(sysfs, "missing"))
+            Dim ports As List(Of String) = New UARTInterface().AutoSense()
+            Assert.Equal("OK", buttons)
+            Assert.Empty(ports)
+        Finally
+            closer.Stop()
+            Environment.SetEnvironmentVariable("SYSFS_ROOT", Nothing)
+            Directory.Delete(sysfs, True)
+        End Try
     End Sub
 End Class
