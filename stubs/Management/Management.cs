@@ -14,7 +14,6 @@ namespace System.Management
     using System.Linq;
     using System.Runtime.InteropServices;
     using System.Text;
-    using System.Text.RegularExpressions;
 
     public class ManagementObjectSearcher
     {
@@ -34,8 +33,7 @@ namespace System.Management
                 throw new ArgumentException("Invalid namespace: " + scope);
             }
 
-            Match from = Regex.Match(query, @"\bFROM\s+(\w+)", RegexOptions.IgnoreCase);
-            if (!string.Equals(from.Groups[1].Value, "MSSerial_PortName", StringComparison.OrdinalIgnoreCase))
+            if (!query.TrimEnd().EndsWith(" FROM MSSerial_PortName", StringComparison.OrdinalIgnoreCase))
             {
                 throw new ArgumentException("Invalid class: " + query);
             }
