@@ -98,8 +98,8 @@ Public Class IK33
     ''' </summary>
     Private Function ReadLED(ByVal Bytes() As Byte, ByVal Offset As Integer) As LEDOutput
         Dim LED As New LEDOutput
-        LED.GShape = Bytes(Offset) \ 16
-        LED.SInput = Bytes(Offset) Mod 16
+        LED.GShape = GetHighNibble(Bytes(Offset))
+        LED.SInput = GetLowNibble(Bytes(Offset))
         LED.LowCO2 = GetInteger(Bytes, Offset + 1)
         LED.HighCO2 = GetInteger(Bytes, Offset + 3)
         If (_MeterID = ThreadDispatcher.SensorType.K33BLG Or _MeterID = ThreadDispatcher.SensorType.K33BLGNEW) And LED.SInput = LEDOutput.Input.CO2 Then

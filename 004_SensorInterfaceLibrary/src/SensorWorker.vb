@@ -101,9 +101,11 @@ Public MustInherit Class SensorWorker
     End Function
 
     Protected Function GetHighNibble(ByRef oByte As Byte) As Byte
+        Return oByte >> 4
     End Function
 
     Protected Function GetLowNibble(ByRef oByte As Byte) As Byte
+        Return oByte And &HF
     End Function
 
     ''' <summary>
