@@ -145,15 +145,17 @@ Public Class BridgeI
         End If
 
         DeviceID = CType(Me.DeviceID, Byte)
-        ' The only way out of this loop is the Success return. Each pass needs the 3-byte reply to
-        ' pass CheckSum and start with 0x11 or 0x31.
-        Do While [Continue] = False
+        ' Retries for up to 5 seconds, as UARTInterface.SendData does. Success needs the 3-byte
+        ' reply to pass CheckSum and start with 0x11 or 0x31.
+        Dim reference = Now
+        Do While [Continue] = False And Now() - reference < TimeSpan.FromSeconds(5)
 
             SyncLock Bridge
 
                 Status = Bridge.SendIICdata(BridgeID, DeviceID, CommandBytes)
                 If Status <> 34 Then
                     theResponse = New Response(Response.ECode.GeneralError)
+                    Thread.Sleep(20)
                     Continue Do
                 End If
 
@@ -173,11 +175,12 @@ Public Class BridgeI
             End SyncLock
 
         Loop
-        Return True
+        'indicate total failure
+        Return False
     End Function
 
     ''' <summary>
-    ''' NumBytes 0 means a 16-byte read, encoded as 0 in the command byte. The reply is NumBytes + 2
+    ''' NumBytes 0 or 16 means a 16-byte read, encoded as 0 in the command byte. The reply is NumBytes + 2
     ''' bytes: a leading byte, the data, then the checksum.
     ''' </summary>
     Public Function GetData(ByVal Address As Integer, ByVal From As CommonInterface.Location, Optional ByVal NumBytes As Integer = 0) As Response Implements ComLibrary.CommonInterface.GetData
@@ -191,6 +194,7 @@ Public Class BridgeI
         Dim Data() As Byte
 
         Dim CommandBytes(2) As Byte
+        If NumBytes = 16 Then NumBytes = 0
         If From = CommonInterface.Location.EEPROM Then CommandBytes(0) = CType(I2C_Read_EEPROM + NumBytes, Byte) _
         Else If From = CommonInterface.Location.RAM Then CommandBytes(0) = CType(I2C_Read_RAM + NumBytes, Byte)
         Data = BitConverter.GetBytes(Address)
@@ -202,17 +206,20 @@ Public Class BridgeI
         Dim Rets As Array = Nothing
         Dim CheckSumStatus As Object
 
-        ' The read command is resent every 20 ms until status 34. After that come up to 10 reads,
-        ' each with at most two attempts, until the checksum matches.
+        ' The read command is sent up to 10 times, 20 ms apart, until status 34. After that come up
+        ' to 10 reads, each with at most two attempts, until the checksum matches.
         SyncLock Bridge
 
             'Send read command
-            Do While Status <> 34
+            Dim sends As Integer = 0
+            Do While Status <> 34 And sends < 10
 
                 Status = Bridge.SendIICdata(BridgeID, DeviceID, CommandBytes)
                 Thread.Sleep(20)
+                sends += 1
 
             Loop
+            If Status <> 34 Then Return New Response(Response.ECode.GeneralError)
 
             If NumBytes = 0 Then NumBytes = 16
 
@@ -232,7 +239,8 @@ Public Class BridgeI
 
                 Loop
 
-                CheckSumStatus = CheckSum(Rets)
+                ' A pass whose reads all failed has no reply to check.
+                CheckSumStatus = Status = 34 AndAlso CheckSum(Rets)
                 If CheckSumStatus = False Then Thread.Sleep(20)
                 ' Resetting Status makes the next outer pass read again.
                 Status = 0

@@ -113,7 +113,7 @@ Public Class UARTInterface
         If NumBytes = 0 Then NumBytes = 16
         'Prepare receive buffer
         Dim ReceivedBytes As Byte()
-        ReDim ReceivedBytes(NumBytes + 5)
+        ReDim ReceivedBytes(NumBytes + 4)
         Dim success As Boolean = False
 
         'Package address
@@ -313,7 +313,7 @@ Loop_End:
         Loop
 
         'indicate total failure;
-        Return True
+        Return False
 
     End Function
 

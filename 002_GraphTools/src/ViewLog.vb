@@ -37,9 +37,8 @@ Public Class ViewLog
             Dim Temp_List As New ZedGraph.PointPairList
             Dim timestamp As Double
 
-            ' Records(0) requires at least one record, so an empty log throws here before the
-            ' window is shown.
-            timestamp = CO2Log.Records(0).Timestamp.ToOADate
+            ' An empty log has no first record, and shows an empty graph.
+            If CO2Log.Records.Count > 0 Then timestamp = CO2Log.Records(0).Timestamp.ToOADate
 
             'first fill the points list
             For Each r In CO2Log.Records
@@ -95,7 +94,7 @@ Public Class ViewLog
             YAxisTmp.Scale.FontSpec.FontColor = Color.Red
             YAxisTmp.IsVisible = True
             YAxisTmp.Title.FontSpec.FontColor = Color.Red
-            YAxisTmp.Color = Color.Green 'this is the color of the graph frame
+            YAxisTmp.Color = Color.Red 'this is the color of the graph frame
             YAxisTmp.MajorTic.IsInside = False
             YAxisTmp.MinorTic.IsInside = False
             YAxisTmp.MajorTic.IsOpposite = False
@@ -114,7 +113,7 @@ Public Class ViewLog
             YAxisRH.MinorTic.IsInside = False
             YAxisRH.MajorTic.IsOpposite = False
             YAxisRH.MinorTic.IsOpposite = False
-            YAxisTmp.Scale.Align = ZedGraph.AlignP.Inside
+            YAxisRH.Scale.Align = ZedGraph.AlignP.Inside
 
 
             'Cursor line

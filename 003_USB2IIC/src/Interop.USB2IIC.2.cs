@@ -4,9 +4,9 @@ namespace USB2IIC
 
     /// <summary>
     /// The interface is matched to the COM type by this GUID, so it must not change while the
-    /// registered component keeps it. TypeLibType 0x1040 marks a dispatch-only interface, so every
-    /// call is late-bound through IDispatch::Invoke, and only the DispId values select the method.
-    /// Their order in this file does not matter.
+    /// registered component keeps it. TypeLibType 0x1040 marks a dual interface, so a late-bound
+    /// call is selected by its DispId, and an early-bound one by its vtable slot: the methods stand
+    /// in the component's order, which follows the DispIds.
     /// </summary>
     [global::System.Runtime.InteropServices.GuidAttribute("E0C25C98-93A6-4D0C-A58A-25A24CE993A6")]
     [global::System.Runtime.InteropServices.ComImportAttribute()]
@@ -14,9 +14,8 @@ namespace USB2IIC
     public interface IUSB2IICcom_Exe
     {
         /// <summary>
-        /// The DispIds are not contiguous in file order. The burst methods use 8 and 9 while
-        /// InitUSB and UnInitUSB use 6 and 7. Renumbering any of them to tidy the sequence would
-        /// route calls to the wrong method on the component.
+        /// Renumbering or moving any of these methods would route calls to the wrong method on
+        /// the component.
         /// </summary>
         [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000001))]
         [return: global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.Struct)]
@@ -54,6 +53,18 @@ namespace USB2IIC
         void AbortTransfer();
 
         /// <summary>
+        /// InitUSB and UnInitUSB have no return value, so a failure can only surface as a COM
+        /// exception.
+        /// </summary>
+        [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000006))]
+        [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+        void InitUSB();
+
+        [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000007))]
+        [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+        void UnInitUSB();
+
+        /// <summary>
         /// DataTransferBurst and StopBurstMode take the same BridgeID, so a burst started on one
         /// bridge is stopped by naming that same bridge.
         /// </summary>
@@ -65,18 +76,6 @@ namespace USB2IIC
         [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000009))]
         [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         void StopBurstMode([global::System.Runtime.InteropServices.InAttribute()] [global::System.Runtime.InteropServices.MarshalAs(global::System.Runtime.InteropServices.UnmanagedType.BStr)] string BridgeID);
-
-        /// <summary>
-        /// InitUSB and UnInitUSB have no return value, so a failure can only surface as a COM
-        /// exception.
-        /// </summary>
-        [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000006))]
-        [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        void InitUSB();
-
-        [global::System.Runtime.InteropServices.DispIdAttribute(unchecked((int)0x00000007))]
-        [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        void UnInitUSB();
 
         /// <summary>
         /// Power is a plain int here. Its allowed values are set by the component and are not

@@ -18,7 +18,7 @@ Public Class IK22PWM
     End Sub
     ''' <summary>
     ''' A set bit 4 or bit 8 means off. MeterControl, Frac and DynamicFrac must come from the last
-    ''' Poll, or the Byte can overflow or change another bit.
+    ''' Poll or SaveFrac, or the Byte can overflow or change another bit.
     ''' </summary>
     Public Sub SaveFrac(ByVal iStaticFrac As Byte, ByVal iFrac As Boolean, ByVal iDynFrac As Boolean)
         If Not Frac = iFrac Then
@@ -27,6 +27,7 @@ Public Class IK22PWM
             Else
                 MeterControl -= 4
             End If
+            Frac = iFrac
         End If
         If Not DynamicFrac = iDynFrac Then
             If DynamicFrac Then
@@ -34,6 +35,7 @@ Public Class IK22PWM
             Else
                 MeterControl -= 8
             End If
+            DynamicFrac = iDynFrac
         End If
 
         Dim Data() As Byte = New Byte() {MeterControl}

@@ -23,8 +23,8 @@ Public Class IK30
     End Sub
 
     ''' <summary>
-    ''' Frac and DynamicFrac must still match the bits in MeterControl from the last Poll,
-    ''' because the bits are flipped by adding or subtracting rather than by masking.
+    ''' Frac and DynamicFrac must still match the bits in MeterControl from the last Poll or
+    ''' SaveFrac, because the bits are flipped by adding or subtracting rather than by masking.
     ''' </summary>
     Public Sub SaveFrac(ByVal iStaticFrac As Byte, ByVal iFrac As Boolean, ByVal iDynFrac As Boolean)
         ' Bit 4 set means fractional mode is off, so turning it off adds 4 and turning it on
@@ -35,6 +35,7 @@ Public Class IK30
             Else
                 MeterControl = MeterControl - 4
             End If
+            Frac = iFrac
         End If
         If DynamicFrac <> iDynFrac Then
             If DynamicFrac Then
@@ -42,6 +43,7 @@ Public Class IK30
             Else
                 MeterControl = MeterControl - 8
             End If
+            DynamicFrac = iDynFrac
         End If
         ' MeterControl goes to register 62 as one byte. The static value goes to 74, which
         ' Poll reads back as byte 10 of the block at 64.
@@ -125,7 +127,8 @@ Public Class IK30
     Public Sub Save_Output(ByVal oOutputConfig As OutputConfig, ByVal Output As Integer)
         Dim b() As Byte
         ' Equal low and high CO2 are accepted and give a span of zero.
-        If oOutputConfig.HighCO2 < oOutputConfig.LowCO2 Or oOutputConfig.HighVoltage > 10 Or oOutputConfig.HighVoltage < 0 Or oOutputConfig.LowVoltage > 10 Or oOutputConfig.LowVoltage < 0 Then
+        Dim FullScale As Integer = If(Output = 1, 10, 5)
+        If oOutputConfig.HighCO2 < oOutputConfig.LowCO2 Or oOutputConfig.HighVoltage > FullScale Or oOutputConfig.HighVoltage < 0 Or oOutputConfig.LowVoltage > FullScale Or oOutputConfig.LowVoltage < 0 Then
             FailedEventRaiser(Me, New TaskErrorEventArgs("Save_Output", TaskErrorEventArgs.TaskErrorEnum.OutOfRange))
             Exit Sub
         End If

@@ -155,7 +155,8 @@ Public Class IK33
             Dim evntComplete As New TaskCompleteEventArgs("Save_LED")
             CompleteEventRaiser(Me, evntComplete)
         Catch ex As Exception
-
+            ' Usually a threshold or nibble too large for its field.
+            FailedEventRaiser(Me, New TaskErrorEventArgs("Save_LED", TaskErrorEventArgs.TaskErrorEnum.OutOfRange))
         End Try
 
 

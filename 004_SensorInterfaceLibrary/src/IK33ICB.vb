@@ -57,13 +57,15 @@ Public Class IK33ICB : Inherits SensorWorker
     Public Sub SaveFrac(ByVal iStaticFrac As Byte, ByVal iFrac As Boolean, ByVal iDynFrac As Boolean)
         ' Bits 4 and 8 of MeterControl are inverted: a set bit means Frac or dynamic Frac is off
         ' (see Poll). A bit is added only when switching off and subtracted only when switching
-        ' on, so Frac, DynamicFrac and MeterControl must all come from the same Poll.
+        ' on, so Frac, DynamicFrac and MeterControl must all come from the same Poll or SaveFrac.
         Dim CtrlData(0), StaticFracByte(0) As Byte
         If (Frac <> iFrac) Then
             If Frac = True Then MeterControl += 4 Else MeterControl -= 4
+            Frac = iFrac
         End If
         If (DynamicFrac <> iDynFrac) Then
             If DynamicFrac = True Then MeterControl += 8 Else MeterControl -= 8
+            DynamicFrac = iDynFrac
         End If
         CtrlData(0) = MeterControl
         TheBridge.SendData(&H3E, 0, CtrlData)

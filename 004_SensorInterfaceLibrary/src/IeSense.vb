@@ -39,6 +39,7 @@ Public Class IeSense
             Else
                 MeterControl -= 4
             End If
+            Frac = iFrac
         End If
         If Not DynamicFrac = iDynFrac Then
             If DynamicFrac Then
@@ -46,6 +47,7 @@ Public Class IeSense
             Else
                 MeterControl -= 8
             End If
+            DynamicFrac = iDynFrac
         End If
 
         Dim Data() As Byte = New Byte() {MeterControl}

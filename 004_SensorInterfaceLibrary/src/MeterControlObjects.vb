@@ -41,7 +41,8 @@ Public Class Log
         Serial = sHeader(0)
 
         For i As Integer = 3 To sFile.Count - 1
-            Dim sReading() As String = sFile(i).Split(",")
+            ' Only commas outside the quotes split, so a decimal comma stays in its field.
+            Dim sReading() As String = System.Text.RegularExpressions.Regex.Split(sFile(i), ",(?=(?:[^""]*""[^""]*"")*[^""]*$)")
             For i2 As Integer = 0 To sReading.Length - 1
                 ' Record.ToCSV wraps Temp and RH in double quotes, so the quotes are removed
                 ' before conversion.
@@ -97,9 +98,10 @@ Public Class Log
     End Property
 
     Public Function ToCSV() As String
-        ' These are the three lines the CSV constructor skips. The TempInC value is written as Not
-        ' FConvert, because converted output is in Fahrenheit.
-        Dim returnString As String = "SensorID,StartTime,StopTime,TempInC" & vbCrLf & Serial & "," & StartTime.ToString & "," & StopTime.ToString & "," & (Not mFConvert).ToString & vbCrLf & "Timestamp,CO2,Temp,RH"
+        ' These are the three lines the CSV constructor skips. TempInC is True only for records
+        ' stored in Celsius and written unconverted: converted output and records stored in
+        ' Fahrenheit are written in Fahrenheit.
+        Dim returnString As String = "SensorID,StartTime,StopTime,TempInC" & vbCrLf & Serial & "," & StartTime.ToString & "," & StopTime.ToString & "," & (mStoredInC And Not mFConvert).ToString & vbCrLf & "Timestamp,CO2,Temp,RH"
         If Records.Count > 0 Then
             For Each Reading As Record In Records
                 returnString &= vbCrLf & Reading.ToCSV()

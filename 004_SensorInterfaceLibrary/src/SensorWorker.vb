@@ -232,7 +232,7 @@ Public MustInherit Class SensorWorker
         Try
             Dim request = DirectCast(WebRequest.Create("http://www.sensor-reports.example/error_report.php?message=" & WebUtility.UrlEncode(message)), HttpWebRequest)
 
-            request.GetResponse()
+            request.GetResponse().Close()
         Catch ex As Exception
 
         End Try

@@ -56,7 +56,7 @@ Public Class ThreadDispatcher
         K30FS = 127
     End Enum
     Public MeterID As SensorType
-    Dim _Serial As Integer
+    Dim _Serial As Long
     Dim _I2CAddress As Byte
     Dim _MeterID As Integer
     ''' <summary>
@@ -96,8 +96,7 @@ Public Class ThreadDispatcher
             IdentifySensorThread.Abort()
             Throw New Exception("Sensor Failed to Initalize. Please ensure connection.")
         End If
-        ' The ID must be one of the listed cases, otherwise _SensorInterface and _oSensorType
-        ' remain Nothing.
+        ' An ID that is not one of the listed cases has no worker, and the constructor throws.
         MeterID = _MeterID
         Select Case _MeterID
             Case 54
@@ -145,6 +144,8 @@ Public Class ThreadDispatcher
             Case 110
                 _SensorInterface = New IK33ICB(TheBridge)
                 _oSensorType = GetType(IK33ICB)
+            Case Else
+                Throw New Exception("Sensor type " & _MeterID & " is not supported.")
         End Select
 
     End Sub
@@ -173,8 +174,10 @@ Public Class ThreadDispatcher
     ''' Starts the thread dispatcher which will try to gain control over the port and pass commands to the thread
     ''' </summary>
     Public Sub Start()
-        ' The threads are created with the instance, so a second call to Start throws
+        ' Threads that StopTasks ended are replaced, while a second call during a run throws
         ' ThreadStateException.
+        If Not _SearcherThread.IsAlive Then _SearcherThread = New Thread(AddressOf LookforWork)
+        If Not _PollingThread.IsAlive Then _PollingThread = New Thread(AddressOf PollSensor)
         _RunningStatus = True
         _SearcherThread.Start()
         _PollingThread.Start()
@@ -223,7 +226,7 @@ Public Class ThreadDispatcher
         Dim Job As TaskAttributes
         While True
             ' A job ends only when its sensor method raises TaskCompleted or TaskFailure, or when
-            ' DoWork rejects it. Until then no further job starts.
+            ' DoWork rejects or fails it. Until then no further job starts.
             If _CurrentJob Is Nothing And _JobQueue.Count > 0 And _WorkerThread.IsAlive = False Then
                 SyncLock Me
                     ' This is the only place that dequeues, so the unlocked Count check above
@@ -249,7 +252,9 @@ Public Class ThreadDispatcher
         ' throws AmbiguousMatchException.
         Dim Task As MethodInfo = _oSensorType.GetMethod(Job.TaskToComplete)
         If Task IsNot Nothing And Job IsNot Nothing Then
-            ' The casts keep the same object, and Invoke dispatches on its runtime type.
+            ' The casts keep the same object, and Invoke dispatches on its runtime type. Values
+            ' that do not fit the method, or make it throw, fail the job.
+            Try
             Select Case MeterID
                 Case 54
                     Task.Invoke(CType(_SensorInterface, IK22), Job.Value)
@@ -282,6 +287,10 @@ Public Class ThreadDispatcher
                 Case 93
                     Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
             End Select
+            Catch ex As Exception When Not TypeOf ex Is ThreadAbortException
+                RaiseEvent TaskFailure(Me, New TaskErrorEventArgs(Job.TaskToComplete, TaskErrorEventArgs.TaskErrorEnum.IncorrectValueType))
+                _CurrentJob = Nothing
+            End Try
         Else
             ' Unknown task names are reported as TaskNotValid and the slot is cleared so the next
             ' job can start.

@@ -32,6 +32,7 @@ Public Class ComLibraryTests
         Dim block As Byte() = Enumerable.Range(1, 16).Select(Function(i) CByte(i)).ToArray()
         Assert.Equal(Response.ECode.Success, bridge.SendData(&H300, EEPROM, block).Code)
         Assert.Equal(block, bridge.GetData(&H300, EEPROM, 0).Bytes)
+        Assert.Equal(block, bridge.GetData(&H300, EEPROM, 16).Bytes)
         bridge.SendData(&H120, RAM, New Byte() {9, 8, 7})
         Assert.Equal(New Byte() {9, 8, 7}, bridge.GetData(&H120, RAM, 3).Bytes)
         Assert.Equal(New Byte() {0, 0, 0}, bridge.GetData(&H120, EEPROM, 3).Bytes)
@@ -39,6 +40,12 @@ Public Class ComLibraryTests
         File.Move(Environment.GetEnvironmentVariable("SENSOR_IMAGE"), Environment.GetEnvironmentVariable("SENSOR_IMAGE") & ".away")
         SensorLine.WaitFor(Function() removed.Count = 1)
         Assert.Equal("USB2IIC-STAND-IN", removed(0))
+        ' Without the bridge, a write gives up after 5 seconds and a read after 10 sends.
+        Dim write As Task(Of Object) = Task.Run(Function() bridge.SendData(&H300, EEPROM, block))
+        Dim read As Task(Of Response) = Task.Run(Function() bridge.GetData(&H300, EEPROM, 0))
+        Assert.True(Task.WaitAll({write, read}, 15000))
+        Assert.Equal(False, write.Result)
+        Assert.Equal(Response.ECode.GeneralError, read.Result.Code)
         bridge.Disconnect()
     End Sub
 
@@ -56,6 +63,16 @@ Public Class ComLibraryTests
             Assert.False(uart.Connected)
             Assert.Equal(Response.ECode.NoBridge, uart.GetData(40, RAM, 7).Code)
         End Using
+
+        ' A device that never answers: the write fails after 5 seconds.
+        Dim silent As String = Path.GetTempFileName() & ".pty"
+        Dim sink As Process = Process.Start("socat", "pty,raw,echo=0,link=" & silent & " SYSTEM:""cat >/dev/null""")
+        SensorLine.WaitFor(Function() File.Exists(silent))
+        Dim mute As New UARTInterface With {._portName = silent}
+        Assert.True(mute.Connect())
+        Assert.Equal(False, mute.SendData(&H300, EEPROM, New Byte() {1}))
+        mute.Disconnect()
+        sink.Kill()
 
         Dim missing As New UARTInterface
         missing._portName = "/nonexistent/tty"

@@ -20,6 +20,11 @@ Public Class DispatcherTests
                 Assert.Equal(BitConverter.ToString(line.Read(40, CommonInterface.Location.RAM, 4)), dispatcher._SensorInterface.Serial)
             End Using
         Next
+        ' A meter ID that no worker serves.
+        Using line As New SensorLine("K22LO", bridge:=True)
+            line.Transport.SendData(46, CommonInterface.Location.RAM, New Byte() {&H7E})
+            Assert.Throws(Of Exception)(Function() New ThreadDispatcher(line.Transport))
+        End Using
     End Sub
 
     <Fact>
@@ -29,14 +34,18 @@ Public Class DispatcherTests
             Dim events As New Events(dispatcher)
             dispatcher.AddJob(New TaskAttributes("SaveABC", New Object() {0, 12, 250}))
             dispatcher.AddJob(New TaskAttributes("NoSuchTask"))
-            Assert.Equal(2, dispatcher.JobCount)
+            dispatcher.AddJob(New TaskAttributes("SaveABC", New Object() {0}))
+            Assert.Equal(3, dispatcher.JobCount)
             Assert.False(dispatcher.Busy)
 
             dispatcher.Start()
             Try
-            SensorLine.WaitFor(Function() events.Failed.Count = 1)
+            SensorLine.WaitFor(Function() events.Failed.Count = 2)
             Assert.Equal("NoSuchTask", events.Failed(0).Task)
             Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.TaskNotValid, events.Failed(0).TaskError)
+            ' Values that do not fit the method fail the job.
+            Assert.Equal("SaveABC", events.Failed(1).Task)
+            Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.IncorrectValueType, events.Failed(1).TaskError)
             Dim worker As IK30 = dispatcher._SensorInterface
             SensorLine.WaitFor(Function() worker.ABCInterval = 250 AndAlso worker.TimeSinceLast = 12)
             Assert.Contains("SaveABC", events.Completed)

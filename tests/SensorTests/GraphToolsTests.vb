@@ -61,9 +61,20 @@ Public Class GraphToolsTests
             Find(Of Button)(titleWindow, "Button1").PerformClick()
             Assert.Equal("Office", pane.Title.Text)
             Assert.False(titleWindow.Visible)
+            ' Closed with its close button, the window opens again.
+            Find(Of Button)(view, "Button1").PerformClick()
+            titleWindow.Close()
+            Find(Of Button)(view, "Button1").PerformClick()
+            Assert.True(Part(Of Customize)(graph, "TitleWindow").Visible)
+            Part(Of Customize)(graph, "TitleWindow").Close()
         Finally
             view.Close()
         End Try
+
+        ' A log with no records shows an empty graph.
+        Dim empty As ViewLog = Part(Of ViewLog)(New GraphForm(New Log(Now)), "GraphWindow")
+        Assert.Equal(0, Find(Of ZedGraphControl)(empty, "Graph").GraphPane.CurveList(0).Points.Count)
+        empty.Close()
     End Sub
 
     <Fact>
@@ -89,9 +100,12 @@ Public Class GraphToolsTests
         Try
             Find(Of Button)(view, "btn_save").PerformClick()
             Assert.True(saveWindow.Visible)
-            Find(Of TextBox)(saveWindow, "TextBox1").Text = "320"
             Find(Of TextBox)(saveWindow, "TextBox2").Text = "200"
             answer.Start()
+            ' An empty width leaves the window open to mend it.
+            Find(Of Button)(saveWindow, "Button1").PerformClick()
+            Assert.True(saveWindow.Visible)
+            Find(Of TextBox)(saveWindow, "TextBox1").Text = "320"
             Find(Of Button)(saveWindow, "Button1").PerformClick()
             answer.Stop()
             Assert.False(saveWindow.Visible)

@@ -53,6 +53,11 @@ Public Class K33Tests
             Assert.Equal(leds, {worker.LEDOne, worker.LEDTwo, worker.LEDThree, worker.LEDFour})
             Assert.InRange(worker.Time, synced.AddSeconds(-2), synced.AddSeconds(1))
             Assert.Equal(New String() {"Poll", "SetABC", "SetAlarms", "SetSleepPeriod", "SetWarmUpPeriod", "Save_LED", "Save_LED", "Save_LED", "Save_LED", "SyncTime", "Poll"}, events.Completed)
+
+            ' A threshold too large to send fails the save.
+            worker.Save_LED(1, LED(Shape.One, Input.Temp, 0, 40000))
+            Assert.Equal("Save_LED", events.Failed.Single().Task)
+            Assert.Equal(TaskErrorEventArgs.TaskErrorEnum.OutOfRange, events.Failed.Single().TaskError)
         End Using
     End Sub
 

@@ -27,6 +27,20 @@ Public Class LogTests
         ' Stored in Fahrenheit, a record reads back in Celsius.
         Assert.Equal(25.5, fahrenheit.Records(0).Temp, 3)
         Assert.Equal(log.StartTime.ToString() & ": CO2: 420 Temp: 77.9 RH: 50", fahrenheit.Records(0).ToString())
+        ' Written again unconverted, the Fahrenheit log says so.
+        Assert.Equal(25.5, New Log(fahrenheit.ToCSV()).Records(0).Temp, 3)
+    End Sub
+
+    <Fact>
+    Public Sub Log_RoundTripsThroughCSV_WhereTheCultureWritesADecimalComma()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim copy As New Log(Sample().ToCSV())
+            Assert.Equal(New Object() {25.5, 50.0}, {copy.Records(0).Temp, copy.Records(0).RH})
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>

@@ -42,6 +42,8 @@ Public Class WorkerSettingsTests
             Assert.Equal(Output(Kind.Analog, 400, 2000, 0, 10), worker.Output1)
             Assert.Equal(Output(Kind.Analog, 300, 2300, 0, 5), worker.Output2)
 
+            ' Saved twice before a Poll, the same setting stays as it is.
+            worker.SaveFrac(60, True, False)
             worker.SaveFrac(60, True, False)
             worker.SaveABC(0, 12, 250)
             ' Output 1 scales 0-10 V, output 2 0-5 V, onto 0-1024.

@@ -63,4 +63,12 @@ public class EventProviderTests
         ((IDisposable)provider).Dispose();
         Assert.Empty(point.Sinks);
     }
+
+    [Fact]
+    public void DriverInterface_StandsInDispIdOrder_ForItsVtableSlots()
+    {
+        var ids = typeof(IUSB2IICcom_Exe).GetMethods().OrderBy(m => m.MetadataToken)
+            .Select(m => m.GetCustomAttribute<System.Runtime.InteropServices.DispIdAttribute>().Value).ToList();
+        Assert.Equal(ids.OrderBy(id => id), ids);
+    }
 }
