@@ -67,12 +67,15 @@ Public Class ComLibraryTests
         ' A device that never answers: the write fails after 5 seconds.
         Dim silent As String = Path.GetTempFileName() & ".pty"
         Dim sink As Process = Process.Start("socat", "pty,raw,echo=0,link=" & silent & " SYSTEM:""cat >/dev/null""")
-        SensorLine.WaitFor(Function() File.Exists(silent))
-        Dim mute As New UARTInterface With {._portName = silent}
-        Assert.True(mute.Connect())
-        Assert.Equal(False, mute.SendData(&H300, EEPROM, New Byte() {1}))
-        mute.Disconnect()
-        sink.Kill()
+        Try
+            SensorLine.WaitFor(Function() File.Exists(silent))
+            Dim mute As New UARTInterface With {._portName = silent}
+            Assert.True(mute.Connect())
+            Assert.Equal(False, mute.SendData(&H300, EEPROM, New Byte() {1}))
+            mute.Disconnect()
+        Finally
+            sink.Kill()
+        End Try
 
         Dim missing As New UARTInterface
         missing._portName = "/nonexistent/tty"
