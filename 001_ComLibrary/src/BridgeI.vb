@@ -180,8 +180,8 @@ Public Class BridgeI
     End Function
 
     ''' <summary>
-    ''' NumBytes 0 or 16 means a 16-byte read, encoded as 0 in the command byte. The reply is NumBytes + 2
-    ''' bytes: a leading byte, the data, then the checksum.
+    ''' NumBytes 0 or 16 means a 16-byte read, encoded as 0 in the command byte. The reply is
+    ''' NumBytes + 2 bytes: a leading byte, the data, then the checksum.
     ''' </summary>
     Public Function GetData(ByVal Address As Integer, ByVal From As CommonInterface.Location, Optional ByVal NumBytes As Integer = 0) As Response Implements ComLibrary.CommonInterface.GetData
         Const I2C_Read_EEPROM = &H40

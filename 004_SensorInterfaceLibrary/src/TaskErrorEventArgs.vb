@@ -31,8 +31,10 @@ Public Class TaskErrorEventArgs : Inherits EventArgs
         _TaskError = TaskError
     End Sub
     ''' <summary>
-    ''' Values are numbered explicitly. OutOfRange is raised by Save_Output's range check, and
-    ''' TaskNotValid by the dispatcher when the method lookup fails.
+    ''' Values are numbered explicitly. OutOfRange is raised by Save_Output's range check and by a
+    ''' failed Save_LED, TaskNotValid by the dispatcher when the method lookup fails, and
+    ''' IncorrectValueType by the dispatcher when a job's values do not fit its method or make it
+    ''' throw.
     ''' </summary>
     Public Enum TaskErrorEnum
         IncorrectValueType = 0
