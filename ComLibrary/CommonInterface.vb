@@ -7,12 +7,6 @@ Public Interface CommonInterface
     Enum Location
         EEPROM
         RAM
-        ' Other files' names for the same two memories.
-        ENTIRE = EEPROM
-        MODULE1 = RAM
-        FRAM = RAM
-        None = EEPROM
-        User = RAM
     End Enum
 
     Function GetData(ByVal Address As Integer, ByVal From As Location, _

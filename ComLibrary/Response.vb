@@ -21,12 +21,6 @@ Public Class Response
         SensorBusy
         Success
         BadChecksum
-        ' Start values that callers give a Response before their read's retry loop.
-        Null
-        OK
-        Error_
-        ' Another name for Success: a read that returned its data.
-        Data = Success
     End Enum
 
 End Class

@@ -69,21 +69,21 @@ Public Class IK22PWM
     Public Overrides Sub Poll()
         MyBase.Poll()
 
-        Dim MeterControl As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim MeterControl As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         ' Each read repeats until it succeeds, with no limit, so Poll blocks while the bridge
         ' fails.
         Do Until MeterControl.Code = ComLibrary.Response.ECode.Success
             MeterControl = TheBridge.GetData(62, ComLibrary.CommonInterface.Location.RAM, 1) 'Read Meter control
         Loop
 
-        Dim ABC As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim ABC As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ABC.Code = ComLibrary.Response.ECode.Success
             ABC = TheBridge.GetData(64, ComLibrary.CommonInterface.Location.RAM, 0) 'Read ABC config
         Loop
 
-        Dim FracRes As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim FracRes As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until FracRes.Code = ComLibrary.Response.ECode.Success
-            FracRes = TheBridge.GetData(20, ComLibrary.CommonInterface.Location.FRAM, 1) 'Read current fraction
+            FracRes = TheBridge.GetData(20, ComLibrary.CommonInterface.Location.RAM, 1) 'Read current fraction
         Loop
 
         'Poll Meter Control

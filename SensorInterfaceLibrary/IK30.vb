@@ -47,8 +47,8 @@ Public Class IK30
         End If
         ' MeterControl goes to register 62 as one byte. The static value goes to 74, which
         ' Poll reads back as byte 10 of the block at 64.
-        TheBridge.SendData(62, CommonInterface.Location.ENTIRE, New Byte() {MeterControl})
-        TheBridge.SendData(74, CommonInterface.Location.ENTIRE, New Byte() {iStaticFrac})
+        TheBridge.SendData(62, CommonInterface.Location.EEPROM, New Byte() {MeterControl})
+        TheBridge.SendData(74, CommonInterface.Location.EEPROM, New Byte() {iStaticFrac})
     End Sub
 
     Public Sub SaveABC(ByVal Target As Integer, ByVal iTimeSinceLast As Integer, ByVal Interval As Integer)
@@ -60,13 +60,13 @@ Public Class IK30
         Dim oout(1) As Byte
         oout(0) = iout(1)
         oout(1) = iout(0)
-        TheBridge.SendData(64, CommonInterface.Location.ENTIRE, oout)
+        TheBridge.SendData(64, CommonInterface.Location.EEPROM, oout)
 
         iout = BitConverter.GetBytes(iTimeSinceLast)
         oout(0) = iout(1)
         oout(1) = iout(0)
         ' Register 68 is byte 4 of the block at 64, which Poll decodes as TimeSinceLast.
-        TheBridge.SendData(68, CommonInterface.Location.ENTIRE, oout)
+        TheBridge.SendData(68, CommonInterface.Location.EEPROM, oout)
 
         CompleteEventRaiser(Me, New TaskCompleteEventArgs("SaveABC"))
 
@@ -76,23 +76,23 @@ Public Class IK30
         MyBase.Poll()
 
 
-        Dim Settings As Response = New Response(Response.ECode.OK, Nothing)
+        Dim Settings As Response = New Response(Response.ECode.NoResponse, Nothing)
         ' The loop retries until the bridge returns data and has no limit, so Poll blocks for
         ' as long as no data arrives.
-        While Settings.Code <> Response.ECode.Data
-            Settings = TheBridge.GetData(62, CommonInterface.Location.ENTIRE, 1)
+        While Settings.Code <> Response.ECode.Success
+            Settings = TheBridge.GetData(62, CommonInterface.Location.EEPROM, 1)
         End While
 
 
-        Dim Settings2 As Response = New Response(Response.ECode.OK, Nothing)
-        While Settings2.Code <> Response.ECode.Data
-            Settings2 = TheBridge.GetData(64, CommonInterface.Location.ENTIRE, 0)
+        Dim Settings2 As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While Settings2.Code <> Response.ECode.Success
+            Settings2 = TheBridge.GetData(64, CommonInterface.Location.EEPROM, 0)
         End While
 
 
-        Dim Settings3 As Response = New Response(Response.ECode.OK, Nothing)
-        While Settings3.Code <> Response.ECode.Data
-            Settings3 = TheBridge.GetData(20, CommonInterface.Location.MODULE1, 1)
+        Dim Settings3 As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While Settings3.Code <> Response.ECode.Success
+            Settings3 = TheBridge.GetData(20, CommonInterface.Location.RAM, 1)
         End While
 
         MeterControl = Settings.Bytes(0)
@@ -185,10 +185,10 @@ Public Class IK30
         ' still raises completion.
         Select Case Output
             Case 2
-                TheBridge.SendData(94, CommonInterface.Location.ENTIRE, LCV)
-                TheBridge.SendData(96, CommonInterface.Location.ENTIRE, HCV)
-                TheBridge.SendData(102, CommonInterface.Location.ENTIRE, LVV)
-                TheBridge.SendData(100, CommonInterface.Location.ENTIRE, HVV)
+                TheBridge.SendData(94, CommonInterface.Location.EEPROM, LCV)
+                TheBridge.SendData(96, CommonInterface.Location.EEPROM, HCV)
+                TheBridge.SendData(102, CommonInterface.Location.EEPROM, LVV)
+                TheBridge.SendData(100, CommonInterface.Location.EEPROM, HVV)
 
                 If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then
                     SetBit(7, 1, False)
@@ -202,10 +202,10 @@ Public Class IK30
                 End If
 
             Case 1
-                TheBridge.SendData(82, CommonInterface.Location.ENTIRE, LCV)
-                TheBridge.SendData(84, CommonInterface.Location.ENTIRE, HCV)
-                TheBridge.SendData(90, CommonInterface.Location.ENTIRE, LVV)
-                TheBridge.SendData(88, CommonInterface.Location.ENTIRE, HVV)
+                TheBridge.SendData(82, CommonInterface.Location.EEPROM, LCV)
+                TheBridge.SendData(84, CommonInterface.Location.EEPROM, HCV)
+                TheBridge.SendData(90, CommonInterface.Location.EEPROM, LVV)
+                TheBridge.SendData(88, CommonInterface.Location.EEPROM, HVV)
 
                 If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then
                     SetBit(7, 0, False)
@@ -215,13 +215,13 @@ Public Class IK30
 
 
             Case 3
-                TheBridge.SendData(108, CommonInterface.Location.ENTIRE, HCV)
-                TheBridge.SendData(106, CommonInterface.Location.ENTIRE, LCV)
+                TheBridge.SendData(108, CommonInterface.Location.EEPROM, HCV)
+                TheBridge.SendData(106, CommonInterface.Location.EEPROM, LCV)
 
 
             Case 4
-                TheBridge.SendData(120, CommonInterface.Location.ENTIRE, HCV)
-                TheBridge.SendData(118, CommonInterface.Location.ENTIRE, LCV)
+                TheBridge.SendData(120, CommonInterface.Location.EEPROM, HCV)
+                TheBridge.SendData(118, CommonInterface.Location.EEPROM, LCV)
 
 
         End Select
@@ -235,23 +235,23 @@ Public Class IK30
 
 
 
-        Dim alloutput As Response = New Response(Response.ECode.OK, Nothing)
-        While alloutput.Code <> Response.ECode.Data
-            alloutput = TheBridge.GetData(80, CommonInterface.Location.ENTIRE, 0)
+        Dim alloutput As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While alloutput.Code <> Response.ECode.Success
+            alloutput = TheBridge.GetData(80, CommonInterface.Location.EEPROM, 0)
         End While
-        Dim output2 As Response = New Response(Response.ECode.OK, Nothing)
-        While output2.Code <> Response.ECode.Data
-            output2 = TheBridge.GetData(96, CommonInterface.Location.ENTIRE, 0)
-        End While
-
-        Dim output34 As Response = New Response(Response.ECode.OK, Nothing)
-        While output34.Code <> Response.ECode.Data
-            output34 = TheBridge.GetData(112, CommonInterface.Location.ENTIRE, 0)
+        Dim output2 As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While output2.Code <> Response.ECode.Success
+            output2 = TheBridge.GetData(96, CommonInterface.Location.EEPROM, 0)
         End While
 
-        Dim bins As Response = New Response(Response.ECode.OK, Nothing)
-        While bins.Code <> Response.ECode.Data
-            bins = TheBridge.GetData(7, CommonInterface.Location.ENTIRE, 1)
+        Dim output34 As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While output34.Code <> Response.ECode.Success
+            output34 = TheBridge.GetData(112, CommonInterface.Location.EEPROM, 0)
+        End While
+
+        Dim bins As Response = New Response(Response.ECode.NoResponse, Nothing)
+        While bins.Code <> Response.ECode.Success
+            bins = TheBridge.GetData(7, CommonInterface.Location.EEPROM, 1)
         End While
 
         If Not GetBit(bins.Bytes, 0, 0) Then Output1.Kind = OutputConfig.OutputType.Digital Else Output1.Kind = OutputConfig.OutputType.Analog

@@ -51,14 +51,14 @@ Public Class IK33
     Public Overrides Sub Poll()
         MyBase.Poll()
 
-        ABC = GetInteger(ReadBlock(64, ComLibrary.CommonInterface.Location.None, 2), 0)
-        Dim Bits() As Byte = ReadBlock(6, ComLibrary.CommonInterface.Location.None, 1)
+        ABC = GetInteger(ReadBlock(64, ComLibrary.CommonInterface.Location.EEPROM, 2), 0)
+        Dim Bits() As Byte = ReadBlock(6, ComLibrary.CommonInterface.Location.EEPROM, 1)
         ' A set bit means off, as UpdateHeart and UpdatePump write it.
         HeartEnabled = Not GetBit(Bits, 0, 0)
         PumpEnabled = Not GetBit(Bits, 0, 1)
 
         ' Registers 160 to 175.
-        Dim Alarms() As Byte = ReadBlock(160, ComLibrary.CommonInterface.Location.None, 0)
+        Dim Alarms() As Byte = ReadBlock(160, ComLibrary.CommonInterface.Location.EEPROM, 0)
         HeartBeat = Alarms(2)
         PumpPeriod = Alarms(3)
         TempLow = GetInteger(Alarms, 4)
@@ -66,17 +66,17 @@ Public Class IK33
         CO2High = GetInteger(Alarms, 12)
 
         ' Registers 176 to 199: the log period and the four LEDs.
-        Dim Settings() As Byte = ReadBlock(176, ComLibrary.CommonInterface.Location.None, 0).Concat(ReadBlock(192, ComLibrary.CommonInterface.Location.None, 8)).ToArray()
+        Dim Settings() As Byte = ReadBlock(176, ComLibrary.CommonInterface.Location.EEPROM, 0).Concat(ReadBlock(192, ComLibrary.CommonInterface.Location.EEPROM, 8)).ToArray()
         LogPeriod = Settings(0) * 65536 + Settings(1) * 256 + Settings(2)
         LEDOne = ReadLED(Settings, 180 - 176)
         LEDTwo = ReadLED(Settings, 185 - 176)
         LEDThree = ReadLED(Settings, 190 - 176)
         LEDFour = ReadLED(Settings, 195 - 176)
 
-        WarmupPeriod = ReadBlock(572, ComLibrary.CommonInterface.Location.None, 1)(0)
+        WarmupPeriod = ReadBlock(572, ComLibrary.CommonInterface.Location.EEPROM, 1)(0)
 
         ' The seconds that SyncTime writes, counted from the same base date.
-        Dim Clock() As Byte = ReadBlock(101, ComLibrary.CommonInterface.Location.User, 4)
+        Dim Clock() As Byte = ReadBlock(101, ComLibrary.CommonInterface.Location.RAM, 4)
         SecTime = Clock(0) * 16777216.0 + Clock(1) * 65536.0 + Clock(2) * 256.0 + Clock(3)
         Time = New DateTime(2000, 1, 1, 1, 0, 0).AddSeconds(SecTime)
 
@@ -141,15 +141,15 @@ Public Class IK33
             ' Any other LEDNum sends nothing but still raises the complete event.
             Select Case LEDNum
                 Case 1
-                    TheBridge.SendData(180, ComLibrary.CommonInterface.Location.None, outarr)
+                    TheBridge.SendData(180, ComLibrary.CommonInterface.Location.EEPROM, outarr)
                 Case 2
-                    TheBridge.SendData(185, ComLibrary.CommonInterface.Location.None, outarr)
+                    TheBridge.SendData(185, ComLibrary.CommonInterface.Location.EEPROM, outarr)
                 Case 3
                     ' LED 3 is split across two writes, at 190 and 192.
-                    TheBridge.SendData(190, ComLibrary.CommonInterface.Location.None, outarr.Take(2).ToArray())
-                    TheBridge.SendData(192, ComLibrary.CommonInterface.Location.None, outarr.Skip(2).ToArray())
+                    TheBridge.SendData(190, ComLibrary.CommonInterface.Location.EEPROM, outarr.Take(2).ToArray())
+                    TheBridge.SendData(192, ComLibrary.CommonInterface.Location.EEPROM, outarr.Skip(2).ToArray())
                 Case 4
-                    TheBridge.SendData(195, ComLibrary.CommonInterface.Location.None, outarr)
+                    TheBridge.SendData(195, ComLibrary.CommonInterface.Location.EEPROM, outarr)
             End Select
 
             Dim evntComplete As New TaskCompleteEventArgs("Save_LED")
@@ -173,7 +173,7 @@ Public Class IK33
             SyncLock TheBridge
                 ' The log record size is set to 0 here and restored to 12 afterwards, as GetLogs
                 ' also does.
-                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
+                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
             End SyncLock
 
             Thread.Sleep(50)
@@ -191,7 +191,7 @@ Public Class IK33
                 Dim evntnew As New TaskProgressUpdateEventArgs("ClearLogs", percent)
                 UpdateEventRaiser(Me, evntnew)
                 SyncLock TheBridge
-                    TheBridge.SendData(i, ComLibrary.CommonInterface.Location.None, outarr)
+                    TheBridge.SendData(i, ComLibrary.CommonInterface.Location.EEPROM, outarr)
                 End SyncLock
                 Thread.Sleep(5)
             Next
@@ -201,10 +201,10 @@ Public Class IK33
             Dim outarr2() As Byte = {50}
 
             SyncLock TheBridge
-                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
-                ' This is a command byte written to User location 96. TestReading uses the same
+                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
+                ' This is a command byte written to RAM location 96. TestReading uses the same
                 ' location.
-                TheBridge.SendData(96, ComLibrary.CommonInterface.Location.User, outarr2)
+                TheBridge.SendData(96, ComLibrary.CommonInterface.Location.RAM, outarr2)
             End SyncLock
 
             Dim evntComplete As New TaskCompleteEventArgs("ClearLogs")
@@ -224,7 +224,7 @@ Public Class IK33
             Dim outarr() As Byte = {0}
 
             SyncLock TheBridge
-                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
+                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
             End SyncLock
 
             Thread.Sleep(50)
@@ -235,8 +235,8 @@ Public Class IK33
             Dim outarr2() As Byte = {50}
 
             SyncLock TheBridge
-                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
-                TheBridge.SendData(96, ComLibrary.CommonInterface.Location.User, outarr2)
+                TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
+                TheBridge.SendData(96, ComLibrary.CommonInterface.Location.RAM, outarr2)
             End SyncLock
 
             Dim evntComplete As New TaskCompleteEventArgs("ClearLogs")
@@ -259,7 +259,7 @@ Public Class IK33
             ' There is no retry limit or delay here; the loop returns only once the device answers
             ' with Success.
             While response.Code <> ComLibrary.Response.ECode.Success
-                response = TheBridge.GetData(512, ComLibrary.CommonInterface.Location.None, 0)
+                response = TheBridge.GetData(512, ComLibrary.CommonInterface.Location.EEPROM, 0)
             End While
 
             strOutput = "Current Logging Parameters: " & ByteToHex(response.Bytes) & vbCrLf
@@ -268,7 +268,7 @@ Public Class IK33
 
             Dim outarr() As Byte = {0}
 
-            TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
+            TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
             strOutput += Date.Now.ToString + ": Log Record Size set to 0" + vbCrLf
 
@@ -285,7 +285,7 @@ Public Class IK33
                 response = New ComLibrary.Response
                 While response.Code <> ComLibrary.Response.ECode.Success
 
-                    response = TheBridge.GetData(i, ComLibrary.CommonInterface.Location.None, 12)
+                    response = TheBridge.GetData(i, ComLibrary.CommonInterface.Location.EEPROM, 12)
 
                 End While
 
@@ -301,7 +301,7 @@ Public Class IK33
 
             outarr = {12}
 
-            TheBridge.SendData(516, ComLibrary.CommonInterface.Location.None, outarr)
+            TheBridge.SendData(516, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
             strOutput += Date.Now.ToString + ": Setting Log Record Size back to 12 bytes" + vbCrLf
 
@@ -472,7 +472,7 @@ Public Class IK33
         outarr(0) = intarr(1)
         outarr(1) = intarr(0)
 
-        TheBridge.SendData(64, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(64, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         Dim evntComplete As New TaskCompleteEventArgs("SetABC")
         CompleteEventRaiser(Me, evntComplete)
@@ -482,7 +482,7 @@ Public Class IK33
     Public Sub TestReading()
         Dim outarr() As Byte = {53}
 
-        TheBridge.SendData(96, ComLibrary.CommonInterface.Location.User, outarr)
+        TheBridge.SendData(96, ComLibrary.CommonInterface.Location.RAM, outarr)
 
     End Sub
 
@@ -495,7 +495,7 @@ Public Class IK33
         Dim outarr(0) As Byte
         outarr(0) = Length
 
-        TheBridge.SendData(162, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(162, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
     End Sub
 
@@ -505,7 +505,7 @@ Public Class IK33
         Dim outarr(0) As Byte
         outarr(0) = Length
 
-        TheBridge.SendData(163, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(163, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
     End Sub
 
@@ -521,7 +521,7 @@ Public Class IK33
         outarr(2) = arr(1)
         outarr(3) = arr(0)
 
-        TheBridge.SendData(101, ComLibrary.CommonInterface.Location.User, outarr)
+        TheBridge.SendData(101, ComLibrary.CommonInterface.Location.RAM, outarr)
 
         Dim evntComplete As New TaskCompleteEventArgs("SyncTime")
         CompleteEventRaiser(Me, evntComplete)
@@ -540,7 +540,7 @@ Public Class IK33
         outarr(1) = intarr(1)
         outarr(2) = intarr(0)
 
-        TheBridge.SendData(176, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(176, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         Dim evntComplete As New TaskCompleteEventArgs("SetSleepPeriod")
         CompleteEventRaiser(Me, evntComplete)
@@ -549,7 +549,7 @@ Public Class IK33
     Public Sub SetWarmUpPeriod(ByVal Delay As Byte)
         Dim outarr() As Byte = {Delay}
 
-        TheBridge.SendData(572, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(572, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         Dim evntComplete As New TaskCompleteEventArgs("SetWarmUpPeriod")
         CompleteEventRaiser(Me, evntComplete)
@@ -563,20 +563,20 @@ Public Class IK33
         outarr(0) = intarr(1)
         outarr(1) = intarr(0)
 
-        TheBridge.SendData(164, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(164, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         intarr = BitConverter.GetBytes(Temp_High)
         outarr(0) = intarr(1)
         outarr(1) = intarr(0)
 
-        TheBridge.SendData(166, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(166, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         ' CO2_High is sent as given on every model, with no division by 10.
         intarr = BitConverter.GetBytes(CO2_High)
         outarr(0) = intarr(1)
         outarr(1) = intarr(0)
 
-        TheBridge.SendData(172, ComLibrary.CommonInterface.Location.None, outarr)
+        TheBridge.SendData(172, ComLibrary.CommonInterface.Location.EEPROM, outarr)
 
         Dim evntComplete As New TaskCompleteEventArgs("SetAlarms")
         CompleteEventRaiser(Me, evntComplete)

@@ -114,19 +114,19 @@ Public Class IK33ICB : Inherits SensorWorker
     ''' </summary>
     Public Overrides Sub Poll()
         MyBase.Poll()
-        Dim CtrlPack As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim CtrlPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until CtrlPack.Code = ComLibrary.Response.ECode.Success
             CtrlPack = TheBridge.GetData(&H3E, 0, 1)
         Loop
-        Dim ReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim ReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ReadPack.Code = ComLibrary.Response.ECode.Success
             ReadPack = TheBridge.GetData(&H8, 1, 2)
         Loop
-        Dim ABCPack As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim ABCPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ABCPack.Code = ComLibrary.Response.ECode.Success
             ABCPack = TheBridge.GetData(&H40, 0, 0)
         Loop
-        Dim OpReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim OpReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until OpReadPack.Code = ComLibrary.Response.ECode.Success
             OpReadPack = TheBridge.GetData(&H14, 1, 1)
         Loop
@@ -156,19 +156,19 @@ Public Class IK33ICB : Inherits SensorWorker
     ''' Updates the Output Properties
     ''' </summary>
     Public Sub Update_Outputs()
-        Dim resp1 As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim resp1 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp1.Code = ComLibrary.Response.ECode.Success
             resp1 = TheBridge.GetData(&H50, 0, 0)  'read output 1
         Loop
-        Dim resp2 As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim resp2 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp2.Code = ComLibrary.Response.ECode.Success
             resp2 = TheBridge.GetData(&H60, 0, 0)  'read output 2
         Loop
-        Dim resp3 As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim resp3 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp3.Code = ComLibrary.Response.ECode.Success
             resp3 = TheBridge.GetData(&H70, 0, 0)
         Loop
-        Dim resp4 As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim resp4 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp4.Code = ComLibrary.Response.ECode.Success
             resp4 = TheBridge.GetData(7, 0, 1)  'read output logic
         Loop

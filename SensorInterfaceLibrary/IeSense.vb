@@ -85,19 +85,19 @@ Public Class IeSense
     ''' </summary>
     Public Overrides Sub Poll()
         MyBase.Poll()
-        Dim MeterControl As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim MeterControl As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until MeterControl.Code = ComLibrary.Response.ECode.Success
             MeterControl = TheBridge.GetData(62, ComLibrary.CommonInterface.Location.RAM, 1) 'Read Meter control
         Loop
 
-        Dim ABC As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim ABC As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ABC.Code = ComLibrary.Response.ECode.Success
             ABC = TheBridge.GetData(64, ComLibrary.CommonInterface.Location.RAM, 0) 'Read ABC config
         Loop
 
-        Dim FracRes As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+        Dim FracRes As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until FracRes.Code = ComLibrary.Response.ECode.Success
-            FracRes = TheBridge.GetData(20, ComLibrary.CommonInterface.Location.FRAM, 1) 'Read current fraction
+            FracRes = TheBridge.GetData(20, ComLibrary.CommonInterface.Location.RAM, 1) 'Read current fraction
         Loop
 
         'Poll Meter Control
@@ -232,27 +232,27 @@ Public Class IeSense
 
         Try
 
-            Dim ImageO1 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+            Dim ImageO1 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
             Do Until ImageO1.Code = ComLibrary.Response.ECode.Success
                 ImageO1 = TheBridge.GetData(80, ComLibrary.CommonInterface.Location.RAM, 0)
             Loop
 
-            Dim ImageO2 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+            Dim ImageO2 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
             Do Until ImageO2.Code = ComLibrary.Response.ECode.Success
                 ImageO2 = TheBridge.GetData(96, ComLibrary.CommonInterface.Location.RAM, 0)
             Loop
 
-            Dim ImageO3 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+            Dim ImageO3 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
             Do Until ImageO3.Code = ComLibrary.Response.ECode.Success
                 ImageO3 = TheBridge.GetData(112, ComLibrary.CommonInterface.Location.RAM, 0)
             Loop
 
-            Dim ImageO4 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+            Dim ImageO4 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
             Do Until ImageO4.Code = ComLibrary.Response.ECode.Success
                 ImageO4 = TheBridge.GetData(128, ComLibrary.CommonInterface.Location.RAM, 0)
             Loop
 
-            Dim ImageO5 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.Null, Nothing)
+            Dim ImageO5 As ComLibrary.Response = New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
             Do Until ImageO5.Code = ComLibrary.Response.ECode.Success
                 ImageO5 = TheBridge.GetData(0, ComLibrary.CommonInterface.Location.RAM, 0)
             Loop

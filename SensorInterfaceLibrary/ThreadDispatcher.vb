@@ -150,7 +150,7 @@ Public Class ThreadDispatcher
 
     End Sub
     Private Sub IdentifySensor()
-        Dim InfoPacket As New ComLibrary.Response(ComLibrary.Response.ECode.Error_, Nothing)
+        Dim InfoPacket As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until InfoPacket.Code = ComLibrary.Response.ECode.Success
             InfoPacket = TheBridge.GetData(32, 1, 0)
         Loop
