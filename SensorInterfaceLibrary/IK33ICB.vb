@@ -68,11 +68,11 @@ Public Class IK33ICB : Inherits SensorWorker
             DynamicFrac = iDynFrac
         End If
         CtrlData(0) = MeterControl
-        TheBridge.SendData(&H3E, 0, CtrlData)
+        TheBridge.SendData(&H3E, ComLibrary.CommonInterface.Location.EEPROM, CtrlData)
         StaticFracByte(0) = iStaticFrac
         ' Register &H4A is offset 10 of the &H40 block, the byte Poll reads back as
         ' StaticFracValue.
-        TheBridge.SendData(&H4A, 0, StaticFracByte)
+        TheBridge.SendData(&H4A, ComLibrary.CommonInterface.Location.EEPROM, StaticFracByte)
     End Sub
     ''' <summary>
     ''' Saves the ABC settings 
@@ -91,19 +91,19 @@ Public Class IK33ICB : Inherits SensorWorker
         TempArray(1) = TempData(0)
         ' Addresses follow the block Poll reads from &H40: offset 0 interval, 2 limit, 4 time, 6
         ' sample.
-        TheBridge.SendData(&H40, 0, TempArray)
+        TheBridge.SendData(&H40, ComLibrary.CommonInterface.Location.EEPROM, TempArray)
         TempData = BitConverter.GetBytes(Time)
         TempArray(0) = TempData(1)
         TempArray(1) = TempData(0)
-        TheBridge.SendData(&H44, 0, TempArray)
+        TheBridge.SendData(&H44, ComLibrary.CommonInterface.Location.EEPROM, TempArray)
         TempData = BitConverter.GetBytes(Sample)
         TempArray(0) = TempData(1)
         TempArray(1) = TempData(0)
-        TheBridge.SendData(&H46, 0, TempArray)
+        TheBridge.SendData(&H46, ComLibrary.CommonInterface.Location.EEPROM, TempArray)
         TempData = BitConverter.GetBytes(Limit)
         TempArray(0) = TempData(1)
         TempArray(1) = TempData(0)
-        TheBridge.SendData(&H42, 0, TempArray)
+        TheBridge.SendData(&H42, ComLibrary.CommonInterface.Location.EEPROM, TempArray)
         Dim eventargs As New TaskCompleteEventArgs("SaveABC")
         CompleteEventRaiser(Me, eventargs)
     End Sub
@@ -116,19 +116,19 @@ Public Class IK33ICB : Inherits SensorWorker
         MyBase.Poll()
         Dim CtrlPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until CtrlPack.Code = ComLibrary.Response.ECode.Success
-            CtrlPack = TheBridge.GetData(&H3E, 0, 1)
+            CtrlPack = TheBridge.GetData(&H3E, ComLibrary.CommonInterface.Location.EEPROM, 1)
         Loop
         Dim ReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ReadPack.Code = ComLibrary.Response.ECode.Success
-            ReadPack = TheBridge.GetData(&H8, 1, 2)
+            ReadPack = TheBridge.GetData(&H8, ComLibrary.CommonInterface.Location.RAM, 2)
         Loop
         Dim ABCPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until ABCPack.Code = ComLibrary.Response.ECode.Success
-            ABCPack = TheBridge.GetData(&H40, 0, 0)
+            ABCPack = TheBridge.GetData(&H40, ComLibrary.CommonInterface.Location.EEPROM, 0)
         Loop
         Dim OpReadPack As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until OpReadPack.Code = ComLibrary.Response.ECode.Success
-            OpReadPack = TheBridge.GetData(&H14, 1, 1)
+            OpReadPack = TheBridge.GetData(&H14, ComLibrary.CommonInterface.Location.RAM, 1)
         Loop
 
         ' A set bit means the feature is off, the same inversion SaveFrac relies on.
@@ -158,19 +158,19 @@ Public Class IK33ICB : Inherits SensorWorker
     Public Sub Update_Outputs()
         Dim resp1 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp1.Code = ComLibrary.Response.ECode.Success
-            resp1 = TheBridge.GetData(&H50, 0, 0)  'read output 1
+            resp1 = TheBridge.GetData(&H50, ComLibrary.CommonInterface.Location.EEPROM, 0)  'read output 1
         Loop
         Dim resp2 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp2.Code = ComLibrary.Response.ECode.Success
-            resp2 = TheBridge.GetData(&H60, 0, 0)  'read output 2
+            resp2 = TheBridge.GetData(&H60, ComLibrary.CommonInterface.Location.EEPROM, 0)  'read output 2
         Loop
         Dim resp3 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp3.Code = ComLibrary.Response.ECode.Success
-            resp3 = TheBridge.GetData(&H70, 0, 0)
+            resp3 = TheBridge.GetData(&H70, ComLibrary.CommonInterface.Location.EEPROM, 0)
         Loop
         Dim resp4 As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until resp4.Code = ComLibrary.Response.ECode.Success
-            resp4 = TheBridge.GetData(7, 0, 1)  'read output logic
+            resp4 = TheBridge.GetData(7, ComLibrary.CommonInterface.Location.EEPROM, 1)  'read output logic
         Loop
 
         'Read Output 1
@@ -256,19 +256,19 @@ Public Class IK33ICB : Inherits SensorWorker
                 Case 1
                     ' Addresses are the &H50 block plus the offsets Update_Outputs decodes: 2 low
                     ' CO2, 4 span, 8 long/high, 10 short/low, 12 pulse period.
-                    TheBridge.SendData(&H52, 0, LowCO2)
-                    TheBridge.SendData(&H54, 0, HighCO2)
+                    TheBridge.SendData(&H52, ComLibrary.CommonInterface.Location.EEPROM, LowCO2)
+                    TheBridge.SendData(&H54, ComLibrary.CommonInterface.Location.EEPROM, HighCO2)
                     If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then SetBit(7, 0, False) Else SetBit(7, 0, True)
-                    TheBridge.SendData(&H5A, 0, shortP)
-                    TheBridge.SendData(&H58, 0, longP)
-                    TheBridge.SendData(&H5C, 0, pulseperiod)
+                    TheBridge.SendData(&H5A, ComLibrary.CommonInterface.Location.EEPROM, shortP)
+                    TheBridge.SendData(&H58, ComLibrary.CommonInterface.Location.EEPROM, longP)
+                    TheBridge.SendData(&H5C, ComLibrary.CommonInterface.Location.EEPROM, pulseperiod)
                 ' Output 2 has no pulse period register.
                 Case 2
                     If oOutputConfig.Kind = OutputConfig.OutputType.Digital Then SetBit(7, 1, False) Else SetBit(7, 1, True)
-                    TheBridge.SendData(&H60, 0, LowCO2)
-                    TheBridge.SendData(&H62, 0, HighCO2)
-                    TheBridge.SendData(&H68, 0, shortP)
-                    TheBridge.SendData(&H66, 0, longP)
+                    TheBridge.SendData(&H60, ComLibrary.CommonInterface.Location.EEPROM, LowCO2)
+                    TheBridge.SendData(&H62, ComLibrary.CommonInterface.Location.EEPROM, HighCO2)
+                    TheBridge.SendData(&H68, ComLibrary.CommonInterface.Location.EEPROM, shortP)
+                    TheBridge.SendData(&H66, ComLibrary.CommonInterface.Location.EEPROM, longP)
             End Select
             Dim eventargs As New TaskCompleteEventArgs("Save_Output")
             CompleteEventRaiser(Me, eventargs)

@@ -35,10 +35,6 @@ Public Class ThreadDispatcher
     ''' Defines the supported sensor types
     ''' </summary> 
     Public Enum SensorType
-        ''' <summary>
-        ''' Hex and decimal are mixed: K22OC &amp;H2C is case 44 below, and K33ICBV2 &amp;H6E is
-        ''' case 110.
-        ''' </summary>
         K22OC = &H2C
         K22PWM = 41
         K22LO = 54
@@ -99,49 +95,49 @@ Public Class ThreadDispatcher
         ' An ID that is not one of the listed cases has no worker, and the constructor throws.
         MeterID = _MeterID
         Select Case _MeterID
-            Case 54
+            Case SensorType.K22LO
                 _SensorInterface = New IK22(TheBridge)
                 _oSensorType = GetType(IK22)
-            Case 44
+            Case SensorType.K22OC
                 _SensorInterface = New IK22(TheBridge)
                 _oSensorType = GetType(IK22)
-            Case 41
+            Case SensorType.K22PWM
                 _SensorInterface = New IK22PWM(TheBridge)
                 _oSensorType = GetType(IK22PWM)
-            Case 105
+            Case SensorType.K22OTH
                 _SensorInterface = New IK22PWM(TheBridge)
                 _oSensorType = GetType(IK22PWM)
-            Case &H24
+            Case SensorType.K30
                 _SensorInterface = New IK30(TheBridge)
                 _oSensorType = GetType(IK30)
-            Case 127
+            Case SensorType.K30FS
                 _SensorInterface = New IK30(TheBridge)
                 _oSensorType = GetType(IK30)
-            Case 102
+            Case SensorType.K30V2
                 _SensorInterface = New IK30(TheBridge)
                 _oSensorType = GetType(IK30)
-            Case 81
+            Case SensorType.K33BLG
                 _SensorInterface = New IK33(TheBridge)
                 _oSensorType = GetType(IK33)
-            Case 85
+            Case SensorType.K33ELG
                 _SensorInterface = New IK33(TheBridge)
                 _oSensorType = GetType(IK33)
-            Case 93
+            Case SensorType.K33ELGNEW
                 _SensorInterface = New IK33(TheBridge)
                 _oSensorType = GetType(IK33)
-            Case 106
+            Case SensorType.K33BLGNEW
                 _SensorInterface = New IK33(TheBridge)
                 _oSensorType = GetType(IK33)
-            Case &H50
+            Case SensorType.K33ICB
                 _SensorInterface = New IK33ICB(TheBridge)
                 _oSensorType = GetType(IK33ICB)
-            Case &H4F
+            Case SensorType.eSense
                 _SensorInterface = New IeSense(TheBridge)
                 _oSensorType = GetType(IeSense)
-            Case 98
+            Case SensorType.eSenseOld
                 _SensorInterface = New IeSense(TheBridge)
                 _oSensorType = GetType(IeSense)
-            Case 110
+            Case SensorType.K33ICBV2
                 _SensorInterface = New IK33ICB(TheBridge)
                 _oSensorType = GetType(IK33ICB)
             Case Else
@@ -152,7 +148,7 @@ Public Class ThreadDispatcher
     Private Sub IdentifySensor()
         Dim InfoPacket As New ComLibrary.Response(ComLibrary.Response.ECode.NoResponse, Nothing)
         Do Until InfoPacket.Code = ComLibrary.Response.ECode.Success
-            InfoPacket = TheBridge.GetData(32, 1, 0)
+            InfoPacket = TheBridge.GetData(32, ComLibrary.CommonInterface.Location.RAM, 0)
         Loop
         ' Bytes 8-11 form a big-endian serial, so {0, 1, 0, 2} gives 65538.
         _Serial = InfoPacket.Bytes(8) * 256 ^ 3 + InfoPacket.Bytes(9) * 256 ^ 2 + InfoPacket.Bytes(10) * 256 + InfoPacket.Bytes(11)
@@ -256,35 +252,35 @@ Public Class ThreadDispatcher
             ' that do not fit the method, or make it throw, fail the job.
             Try
             Select Case MeterID
-                Case 54
+                Case SensorType.K22LO
                     Task.Invoke(CType(_SensorInterface, IK22), Job.Value)
-                Case 44
+                Case SensorType.K22OC
                     Task.Invoke(CType(_SensorInterface, IK22), Job.Value)
-                Case 105
+                Case SensorType.K22OTH
                     Task.Invoke(CType(_SensorInterface, IK22PWM), Job.Value)
-                Case 41
+                Case SensorType.K22PWM
                     Task.Invoke(CType(_SensorInterface, IK22PWM), Job.Value)
-                Case &H24
+                Case SensorType.K30
                     Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
-                Case 127
+                Case SensorType.K30FS
                     Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
-                Case 102
+                Case SensorType.K30V2
                     Task.Invoke(CType(_SensorInterface, IK30), Job.Value)
-                Case 81
+                Case SensorType.K33BLG
                     Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
-                Case 85
+                Case SensorType.K33ELG
                     Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
-                Case &H50
+                Case SensorType.K33ICB
                     Task.Invoke(CType(_SensorInterface, IK33ICB), Job.Value)
-                Case 110
+                Case SensorType.K33ICBV2
                     Task.Invoke(CType(_SensorInterface, IK33ICB), Job.Value)
-                Case &H4F
+                Case SensorType.eSense
                     Task.Invoke(CType(_SensorInterface, IeSense), Job.Value)
-                Case 98
+                Case SensorType.eSenseOld
                     Task.Invoke(CType(_SensorInterface, IeSense), Job.Value)
-                Case 106
+                Case SensorType.K33BLGNEW
                     Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
-                Case 93
+                Case SensorType.K33ELGNEW
                     Task.Invoke(CType(_SensorInterface, IK33), Job.Value)
             End Select
             Catch ex As Exception When Not TypeOf ex Is ThreadAbortException
