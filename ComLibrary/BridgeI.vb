@@ -10,7 +10,7 @@ Public Class BridgeI
     Implements CommonInterface
 
     Dim WithEvents Bridge As USB2IICcom_EXE
-    Public Event BridgeConnected(ByVal ByValBridgeID As String, ByVal Str As String)
+    Public Event BridgeConnected(ByVal BridgeID As String, ByVal Str As String)
     Public Event AddBridgeEvent(ByVal bridgeInfo As BridgeInfo)
     Public Event RemoveBridgeEvent(ByVal BridgeID As String)
     Public Event ShowError(ByVal Message As String)
@@ -256,14 +256,14 @@ Public Class BridgeI
             If Rets(0) = &H20 Or Rets(0) = &H40 Then Return New Response(Response.ECode.GeneralError)
 
             Dim Value As String = ""
-            Dim Retstest(NumBytes - 1) As Byte
+            Dim DataBytes(NumBytes - 1) As Byte
 
             ' The data skips the leading byte: Rets(1) through Rets(NumBytes).
             For count As Integer = 1 To NumBytes Step 1
-                Retstest(count - 1) = Rets(count)
+                DataBytes(count - 1) = Rets(count)
             Next
 
-            Return New Response(Response.ECode.Success, Retstest)
+            Return New Response(Response.ECode.Success, DataBytes)
         Else
             Return New Response(Response.ECode.BadChecksum)
         End If

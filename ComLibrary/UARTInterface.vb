@@ -200,14 +200,14 @@ Loop_End:
             'Error Trapping
             If Rets(1) <> &H44 And Rets(1) <> &H46 Then Return New Response(Response.ECode.GeneralError)
             Dim Value As String = ""
-            Dim Retstest(NumBytes - 1) As Byte
+            Dim DataBytes(NumBytes - 1) As Byte
 
             ' Data is copied from reply bytes 3 through NumBytes + 2.
             For count As Integer = 3 To NumBytes + 2 Step 1
-                Retstest(count - 3) = Rets(count)
+                DataBytes(count - 3) = Rets(count)
             Next
 
-            Return New Response(Response.ECode.Success, Retstest)
+            Return New Response(Response.ECode.Success, DataBytes)
 
             'Failed checksum
         Else

@@ -260,12 +260,12 @@ Public Class IeSense
             'Output 1 CO2
             Output1.LowCO2 = GetInteger(ImageO1.Bytes, 2)
 
-            Dim Num10 As Integer = GetUInteger(ImageO1.Bytes, 4)
-            Dim Num11 As Integer = GetUInteger(ImageO1.Bytes, 8)
+            Dim Span As Integer = GetUInteger(ImageO1.Bytes, 4)
+            Dim Volt10 As Integer = GetUInteger(ImageO1.Bytes, 8)
 
             ' This is the inverse of the span in Save_Output, with offset 8 being address 88
             ' (Volt10). For example, a span of 1600 at full scale plus 400 gives 2000.
-            Output1.HighCO2 = (Num10 * Num11) / 16383 + Output1.LowCO2
+            Output1.HighCO2 = (Span * Volt10) / 16383 + Output1.LowCO2
 
             'Read Analog or Digital
             If GetBit(ImageO5.Bytes, 7, 0) Then
@@ -299,26 +299,26 @@ Public Class IeSense
             ' An offset is the address minus the block start. For example, 94 is offset 14 of the
             ' block at 80.
             Output2.LowCO2 = GetInteger(ImageO1.Bytes, 14)
-            Num10 = GetUInteger(ImageO2.Bytes, 4)
+            Volt10 = GetUInteger(ImageO2.Bytes, 4)
             ' Address 96, where Save_Output writes the output 2 span.
-            Num11 = GetUInteger(ImageO2.Bytes, 0)
-            Output2.HighCO2 = (Num10 * Num11) / 16383 + Output2.LowCO2
+            Span = GetUInteger(ImageO2.Bytes, 0)
+            Output2.HighCO2 = (Span * Volt10) / 16383 + Output2.LowCO2
 
             Output3.LowCO2 = GetInteger(ImageO2.Bytes, 10)
-            Num10 = GetUInteger(ImageO2.Bytes, 12)
-            Num11 = GetUInteger(ImageO3.Bytes, 0)
-            Output3.HighCO2 = (Num10 * Num11) / 16383 + Output3.LowCO2
+            Span = GetUInteger(ImageO2.Bytes, 12)
+            Volt10 = GetUInteger(ImageO3.Bytes, 0)
+            Output3.HighCO2 = (Span * Volt10) / 16383 + Output3.LowCO2
 
             ' Address 118 is offset 6 of the block at 112, and the span at 120 is offset 8.
             Output4.LowCO2 = GetInteger(ImageO3.Bytes, 6)
-            Num10 = GetUInteger(ImageO3.Bytes, 8)
-            Num11 = GetUInteger(ImageO3.Bytes, 12)
-            Output4.HighCO2 = (Num10 * Num11) / 16383 + Output4.LowCO2
+            Span = GetUInteger(ImageO3.Bytes, 8)
+            Volt10 = GetUInteger(ImageO3.Bytes, 12)
+            Output4.HighCO2 = (Span * Volt10) / 16383 + Output4.LowCO2
 
             Output5.LowCO2 = GetInteger(ImageO4.Bytes, 2)
-            Num10 = GetUInteger(ImageO4.Bytes, 4)
-            Num11 = GetUInteger(ImageO4.Bytes, 8)
-            Output5.HighCO2 = (Num10 * Num11) / 16383 + Output5.LowCO2
+            Span = GetUInteger(ImageO4.Bytes, 4)
+            Volt10 = GetUInteger(ImageO4.Bytes, 8)
+            Output5.HighCO2 = (Span * Volt10) / 16383 + Output5.LowCO2
         Catch ex As Exception
         End Try
 

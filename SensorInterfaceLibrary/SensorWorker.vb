@@ -224,8 +224,8 @@ Public MustInherit Class SensorWorker
         SendData(msg)
 
         ' raise the completed event to indicate most recent task complete
-        Dim [MyClass] As New TaskCompleteEventArgs("Restore")
-        CompleteEventRaiser(Me, [MyClass])
+        Dim Args As New TaskCompleteEventArgs("Restore")
+        CompleteEventRaiser(Me, Args)
     End Sub
 
     Public Sub SendData(ByVal message As String)
@@ -347,8 +347,8 @@ Public MustInherit Class SensorWorker
             End If
         End If
         ' raise the completed event to indicate most recent task complete
-        Dim [MyClass] As New TaskCompleteEventArgs("Calibrate")
-        CompleteEventRaiser(Me, [MyClass])
+        Dim Args As New TaskCompleteEventArgs("Calibrate")
+        CompleteEventRaiser(Me, Args)
     End Sub
 
 #End Region

@@ -17,36 +17,36 @@ namespace USB2IIC
         /// </summary>
         public int m_dwCookie;
 
-        public void BridgeConnected(string a, string b)
+        public void BridgeConnected(string BridgeID, string DeviceID)
         {
             // A null check is needed because three of the four delegates stay null on every sink.
             if (null != this.m_BridgeConnectedDelegate)
             {
-                this.m_BridgeConnectedDelegate(a, b);
+                this.m_BridgeConnectedDelegate(BridgeID, DeviceID);
             }
         }
 
-        public void BridgeDisconnected(string a)
+        public void BridgeDisconnected(string BridgeID)
         {
             if (null != this.m_BridgeDisconnectedDelegate)
             {
-                this.m_BridgeDisconnectedDelegate(a);
+                this.m_BridgeDisconnectedDelegate(BridgeID);
             }
         }
 
-        public void TransferFinished(object a)
+        public void TransferFinished(object OutData)
         {
             if (null != this.m_TransferFinishedDelegate)
             {
-                this.m_TransferFinishedDelegate(a);
+                this.m_TransferFinishedDelegate(OutData);
             }
         }
 
-        public void TransferError(byte a)
+        public void TransferError(byte ErrorCode)
         {
             if (null != this.m_TransferErrorDelegate)
             {
-                this.m_TransferErrorDelegate(a);
+                this.m_TransferErrorDelegate(ErrorCode);
             }
         }
 
@@ -88,7 +88,7 @@ namespace USB2IIC
         {
             lock (this)
             {
-                int num;
+                int cookie;
                 if (this.m_ConnectionPoint == null)
                 {
                     this.Init();
@@ -97,8 +97,8 @@ namespace USB2IIC
                 // Each handler gets its own sink and cookie. The delegate is set only after Advise
                 // returns, so an event that arrives in between finds the field null and is
                 // dropped. If Advise throws, the sink is never added to the list.
-                this.m_ConnectionPoint.Advise(iHelper, out num);
-                iHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(iHelper, out cookie);
+                iHelper.m_dwCookie = cookie;
                 iHelper.m_BridgeConnectedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(iHelper);
             }
@@ -155,14 +155,14 @@ namespace USB2IIC
         {
             lock (this)
             {
-                int num;
+                int cookie;
                 if (this.m_ConnectionPoint == null)
                 {
                     this.Init();
                 }
                 IUSB2IICcomEvents_SinkHelper iHelper = new IUSB2IICcomEvents_SinkHelper();
-                this.m_ConnectionPoint.Advise(iHelper, out num);
-                iHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(iHelper, out cookie);
+                iHelper.m_dwCookie = cookie;
                 iHelper.m_BridgeDisconnectedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(iHelper);
             }
@@ -211,14 +211,14 @@ namespace USB2IIC
         {
             lock (this)
             {
-                int num;
+                int cookie;
                 if (this.m_ConnectionPoint == null)
                 {
                     this.Init();
                 }
                 IUSB2IICcomEvents_SinkHelper iHelper = new IUSB2IICcomEvents_SinkHelper();
-                this.m_ConnectionPoint.Advise(iHelper, out num);
-                iHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(iHelper, out cookie);
+                iHelper.m_dwCookie = cookie;
                 iHelper.m_TransferFinishedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(iHelper);
             }
@@ -267,14 +267,14 @@ namespace USB2IIC
         {
             lock (this)
             {
-                int num;
+                int cookie;
                 if (this.m_ConnectionPoint == null)
                 {
                     this.Init();
                 }
                 IUSB2IICcomEvents_SinkHelper iHelper = new IUSB2IICcomEvents_SinkHelper();
-                this.m_ConnectionPoint.Advise(iHelper, out num);
-                iHelper.m_dwCookie = num;
+                this.m_ConnectionPoint.Advise(iHelper, out cookie);
+                iHelper.m_dwCookie = cookie;
                 iHelper.m_TransferErrorDelegate = handler;
                 this.m_aEventSinkHelpers.Add(iHelper);
             }
