@@ -115,7 +115,6 @@ Public Class BridgeI
         ' Sized for the command byte, two address bytes and the data. AddCheckSum later appends
         ' one more byte.
         Dim CommandBytes(Bytes.Length + 2) As Byte
-        Dim theResponse As Response
 
         ' A length of 16 is sent as 0 in the command byte, so a 16-byte EEPROM write is 0x30 and a
         ' 3-byte one is 0x33.
@@ -140,11 +139,9 @@ Public Class BridgeI
         Dim BridgeID As String = ""
         Dim DeviceID As Byte = CType(Me.DeviceID, Byte)
         If Not GetActiveBridge(BridgeID) Then
-            theResponse = New Response(Response.ECode.NoBridge)
             Return False
         End If
 
-        DeviceID = CType(Me.DeviceID, Byte)
         ' Retries for up to 5 seconds, as UARTInterface.SendData does. Success needs the 3-byte
         ' reply to pass CheckSum and start with 0x11 or 0x31.
         Dim reference = Now
@@ -154,7 +151,6 @@ Public Class BridgeI
 
                 Status = Bridge.SendIICdata(BridgeID, DeviceID, CommandBytes)
                 If Status <> 34 Then
-                    theResponse = New Response(Response.ECode.GeneralError)
                     Thread.Sleep(20)
                     Continue Do
                 End If
@@ -164,13 +160,9 @@ Public Class BridgeI
                 Status = Bridge.ReadIICdata(BridgeID, DeviceID, 3, Returned)
 
                 If Status = 34 Then
-                    Dim checkSumbool As Boolean = CheckSum(Returned) 'Calculate the CheckSum 
-                    If checkSumbool AndAlso (Returned(0) = &H11 Or Returned(0) = &H31) Then
+                    If CheckSum(Returned) AndAlso (Returned(0) = &H11 Or Returned(0) = &H31) Then
                         Return New Response(Response.ECode.Success)
                     End If
-                    theResponse = New Response(Response.ECode.GeneralError)
-                Else
-                    theResponse = New Response(Response.ECode.GeneralError)
                 End If
             End SyncLock
 
@@ -255,7 +247,6 @@ Public Class BridgeI
             ' A leading byte of 0x20 or 0x40 is treated as failure even when the checksum matches.
             If Rets(0) = &H20 Or Rets(0) = &H40 Then Return New Response(Response.ECode.GeneralError)
 
-            Dim Value As String = ""
             Dim DataBytes(NumBytes - 1) As Byte
 
             ' The data skips the leading byte: Rets(1) through Rets(NumBytes).

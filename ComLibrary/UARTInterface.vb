@@ -120,13 +120,13 @@ Public Class UARTInterface
         Dim CommandBytes As Byte()
         Dim addressBytes() As Byte
         ReDim CommandBytes(4)
-        CommandBytes(0) = CType(&HFE, Byte)
+        CommandBytes(0) = &HFE
 
         'Package read command
         If From = CommonInterface.Location.EEPROM Then
-            CommandBytes(1) = CType(&H46, Byte)
+            CommandBytes(1) = &H46
         ElseIf From = CommonInterface.Location.RAM Then
-            CommandBytes(1) = CType(&H44, Byte)
+            CommandBytes(1) = &H44
         End If
 
         addressBytes = BitConverter.GetBytes(Address)
@@ -140,7 +140,6 @@ Public Class UARTInterface
 
         'Check for port
         If Not comPort.IsOpen Then
-            Dim theResponse As New Response(Response.ECode.NoBridge)
             Return New Response(Response.ECode.NoBridge)
         End If
 
@@ -175,7 +174,6 @@ Public Class UARTInterface
 
                     'Check for error in packet
                     If (ReceivedBytes(1) <> &H44 And ReceivedBytes(1) <> &H46) Or Not ValidatePacket(ReceivedBytes) Then
-                        Dim theResponse As New Response(Response.ECode.GeneralError)
                         Thread.Sleep(5)
                         ' The GoTo leaves the SyncLock, releasing the lock before the next
                         ' attempt.
@@ -191,7 +189,6 @@ Loop_End:
         'Check For NACK
         Dim Rets() As Byte = Nothing
         Dim Status As Object = True
-        Dim tempOffset As Integer = 0
 
         Rets = ReceivedBytes
 
@@ -199,7 +196,6 @@ Loop_End:
 
             'Error Trapping
             If Rets(1) <> &H44 And Rets(1) <> &H46 Then Return New Response(Response.ECode.GeneralError)
-            Dim Value As String = ""
             Dim DataBytes(NumBytes - 1) As Byte
 
             ' Data is copied from reply bytes 3 through NumBytes + 2.
@@ -233,9 +229,9 @@ Loop_End:
 
         'Add Mailbox Write flag
         If From = CommonInterface.Location.EEPROM Then
-            CommandBytes(1) = CType(&H43, Byte)
+            CommandBytes(1) = &H43
         ElseIf From = CommonInterface.Location.RAM Then
-            CommandBytes(1) = CType(&H41, Byte) 'option 'a'
+            CommandBytes(1) = &H41 'option 'a'
         End If
 
         'Add address
@@ -257,7 +253,6 @@ Loop_End:
 
         'check for port
         If Not comPort.IsOpen Then
-            Dim theResponse As New Response(Response.ECode.NoBridge)
             Return False
         End If
 
@@ -299,7 +294,6 @@ Loop_End:
                     comPort.Read(responseBytes, 0, 3)
                     ' Check for NACK
                     If (responseBytes(1) <> &H41 And responseBytes(1) <> &H43) Then
-                        Dim theResponse As New Response(Response.ECode.GeneralError)
                         Thread.Sleep(20)
                         GoTo Loop_End
                     Else

@@ -16,8 +16,7 @@ Public Class ViewLog
     ''' rather than added to.
     ''' </summary>
     Public Sub Show(ByRef CO2Log As Log)
-        Dim myPane As ZedGraph.GraphPane = Graph.GraphPane
-        myPane = New ZedGraph.GraphPane
+        Dim myPane As New ZedGraph.GraphPane
         With myPane
             .Title.Text = "K33 Log Data"
             .XAxis.Title.Text = "Time"

@@ -133,8 +133,6 @@ Public Class IK30
             Exit Sub
         End If
         Dim LV As UShort, HV As UShort, LVV() As Byte, HVV() As Byte, HCV() As Byte, LCV() As Byte
-        Dim I As Integer
-        b = New Byte(1) {}
         ' Output 1 scales 0–10 V and the other outputs scale 0–5 V, both onto 0–1024. For
         ' example, 2.5 V gives 256 on output 1 and 512 on the others.
         If Output = 1 Then

@@ -288,7 +288,6 @@ Public Class IeSense
             Output3.Inversed = Not GetBit(ImageO5.Bytes, 6, 2)
 
             'READ Output 2 Mute Period
-            Dim Unused As Boolean = GetBit(ImageO5.Bytes, 7, 0)
             ' Offset 12 of the block at 128 is address 140, the output 2 mute period.
             Output2.MutePeriod = GetUInteger(ImageO4.Bytes, 12)
 

@@ -242,7 +242,6 @@ Public MustInherit Class SensorWorker
         ' The length is checked before spaces are removed. ByteToHex output passes: "7C 06 " is 6
         ' characters and yields {0x7C, 0x06}. Odd lengths return two zero bytes.
         If (msg.Length Mod 2) = 0 Then
-            Dim comBuffer As String = msg
             Dim b As Byte()
             Dim newmsg As String = msg.Replace(" ", "")
             b = New Byte(newmsg.Length / 2 - 1) {}
