@@ -6,7 +6,7 @@ namespace USB2IIC
     /// exists here; every member is dispatched into the COM server.
     /// </summary>
     [global::System.Runtime.InteropServices.ComImport()]
-    [global::System.Runtime.InteropServices.TypeLibTypeAttribute(((short)(2)))]
+    [global::System.Runtime.InteropServices.TypeLibTypeAttribute(2)]
     [global::System.Runtime.InteropServices.GuidAttribute("61217CA7-6C0B-40F0-8174-26B99070CC79")]
 
     [global::System.Runtime.InteropServices.ComSourceInterfacesAttribute("USB2IIC.IUSB2IICcomEvents\0\0")]
