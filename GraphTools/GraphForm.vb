@@ -11,7 +11,7 @@ Public Class GraphForm
     Public Sub New(ByVal oLog As Log)
         GraphWindow.Show(oLog)
     End Sub
-    Private Sub GraphWindowSave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TitleWindow.SaveClick
+    Private Sub TitleWindowSave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TitleWindow.SaveClick
         GraphWindow.Graph.GraphPane.Title.Text = TitleWindow.TextBox2.Text
         GraphWindow.Graph.Refresh()
         TitleWindow.Hide()
